@@ -344,6 +344,65 @@ Partial Public Class FormMain
     Private HDCInitialImage As IntPtr
 
     ''' <summary>
+    ''' Sets going what the rest of the form expects: the renderer and thumbnail size (chosen as
+    ''' FormT42 chooses its own), the timers, the code names for status pane 5, the selection
+    ''' pens, the subpage strip, the command bars with their status panes, the saved window
+    ''' placement, the scanline overlay (forwarding the mouse to the page beneath) and a blank page.
+    ''' </summary>
+    Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+
+        renderer = New TeletextRenderer
+        For thumnnailFontSize = 1 To UBound(renderer.fontSizes)
+            If renderer.fontSizes(thumnnailFontSize).Width * 40 > 200 Then Exit For
+        Next
+        thumnnailFontSize = thumnnailFontSize - 1
+
+        blinkTimer = New System.Timers.Timer(333.25)
+        AddHandler blinkTimer.Elapsed, AddressOf BlinkTimerElapsed
+        cursorBlinkTimer.Interval = 500
+
+        teletextCode = Split("Alpha Black,Alpha Red,Alpha Green,Alpha Yellow,Alpha Blue,Alpha Magenta,Alpha Cyan,Alpha White,Flash,Steady,End Box,Start Box,Normal Size,Double Height,Double Width,Double Size,Mosaic Black,Mosaic Red,Mosaic Green,Mosaic Yellow,Mosaic Blue,Mosaic Magenta,Mosaic Cyan,Mosaic White,Conceal,Contiguous Mosaics,Separated Mosaics,Escape,Black Background,New Background,Hold Mosaics,Release Mosaics", ",")
+
+        currentDrag.selectionBrush = New SolidBrush(Color.FromArgb(64, 255, 255, 255))
+        currentDrag.framePen = New Pen(Color.White) With {.DashStyle = DashStyle.Dash}
+
+        subpageList.Dock = DockStyle.Fill
+        SplitContainer1.Panel2.Controls.Add(subpageList)
+
+        CommandBars.LoadDesignerBars(Path.Combine(Application.StartupPath, "CommandBars.xml"))
+        CommandBars.LoadCommandBars(APP_NAME, "Settings", "commandbarlayout")
+        mainStatusBar = CommandBars.StatusBar
+        For i As Integer = 1 To 6
+            mainStatusBar.AddPane(i)
+        Next
+        mainStatusBar.Visible = True
+        AddHandler mainStatusBar.MouseDownEvent, AddressOf StatusBar_MouseDownEvent
+
+        AllowDrop = True
+        SetBounds(GetSetting(APP_NAME, "Settings", "left", Left), GetSetting(APP_NAME, "Settings", "top", Top), GetSetting(APP_NAME, "Settings", "width", Width), GetSetting(APP_NAME, "Settings", "height", Height))
+        WindowState = GetSetting(APP_NAME, "Settings", "windowState", WindowState)
+
+        drawScanlinesOnPicturebox()
+        PictureBox3.Parent = PictureBox1
+        PictureBox3.Location = Point.Empty
+        PictureBox3.BackColor = Color.Transparent
+        PictureBox3.Visible = showScanlines
+        AddHandler PictureBox3.MouseDown, AddressOf Picturebox1_MouseDown
+        AddHandler PictureBox3.MouseMove, AddressOf Picturebox1_MouseMove
+        AddHandler PictureBox3.MouseUp, AddressOf Picturebox1_MouseUp
+        AddHandler PictureBox3.MouseDoubleClick, AddressOf Picturebox1_MouseDoubleClick
+
+        clearScreen()
+        clearAndAddEmptyPage()
+        cursorY = 1
+        calculateCurrentFontSize()
+        formLoaded = True
+        enableTimers()
+        Me.Text = "tt-edit []"
+
+    End Sub
+
+    ''' <summary>
     ''' Modal dialogs and long redraws are bracketed by disableTimers and enableTimers so no cursor
     ''' blink or blink redraw runs in between.
     ''' </summary>
@@ -3724,7 +3783,7 @@ Partial Public Class FormMain
 
                 disableTimers()
                 PrintDialog1.Document = PrintDocument1
-                PrintDialog1.ShowDialog()
+                If PrintDialog1.ShowDialog() = DialogResult.OK Then PrintDocument1.Print()
                 enableTimers()
 
             Case 57634

@@ -651,8 +651,8 @@ Public Class FormT42
 
                 If i < 25 Then
                     If lockRow(i) Then
-                        e.Graphics.FillRectangle(brush1, 0, x, PictureBox1.Width, Fix(PictureBox1.Height / 25))
-                        e.Graphics.FillRectangle(brush2, 0, x, 4, Fix(PictureBox1.Height / 25))
+                        e.Graphics.FillRectangle(brush1, 0, x, PictureBox1.Width, PictureBox1.Height \ 25)
+                        e.Graphics.FillRectangle(brush2, 0, x, 4, PictureBox1.Height \ 25)
                     End If
                 End If
 
