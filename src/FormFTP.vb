@@ -30,6 +30,7 @@ Public Class FormFTP
         Dim folder As String = TextBox4.Text.Trim().Trim("/"c)
         If folder <> "" Then folder = folder & "/"
 
+        Dim status As String
         Try
             Dim request As FtpWebRequest = CType(WebRequest.Create("ftp://" & TextBox1.Text.Trim() & "/" & folder & Path.GetFileName(fileName)), FtpWebRequest)
             request.Method = WebRequestMethods.Ftp.UploadFile
@@ -41,13 +42,15 @@ Public Class FormFTP
             End Using
 
             Using response As FtpWebResponse = CType(request.GetResponse(), FtpWebResponse)
-                MessageBox.Show("Uploaded " & Path.GetFileName(fileName) & ": " & response.StatusDescription, "Export to FTP", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                status = response.StatusDescription.Trim()
             End Using
-            Me.DialogResult = Windows.Forms.DialogResult.OK
-
         Catch ex As Exception
             MessageBox.Show("Upload failed: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
+
+        MessageBox.Show("Uploaded " & Path.GetFileName(fileName) & ": " & status, "Export to FTP", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Me.DialogResult = Windows.Forms.DialogResult.OK
 
     End Sub
 End Class

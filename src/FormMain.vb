@@ -12,20 +12,20 @@ Partial Public Class FormMain
     ''' and the flood fill itself) and by the text tool in draw2 (font creation, text colour,
     ''' background mode and TextOut).
     ''' </summary>
-    Private Declare Function SetBkMode Lib "gdi32" (ByVal hdc As Integer, ByVal nBkMode As Integer) As Long
+    Private Declare Function SetBkMode Lib "gdi32" (ByVal hdc As IntPtr, ByVal nBkMode As Integer) As Long
     Private Declare Function DeleteObject Lib "gdi32" (ByVal hObject As System.IntPtr) As Boolean
     Private Declare Function SelectObject Lib "gdi32" (ByVal hdc As System.IntPtr, ByVal hObject As IntPtr) As System.IntPtr
     Private Declare Function GetPixel Lib "gdi32" (ByVal hdc As IntPtr, ByVal x As Integer, ByVal y As Integer) As Integer
     Private Declare Function CreateCompatibleDC Lib "gdi32" (ByVal hdc As IntPtr) As IntPtr
     Private Declare Function CreatePatternBrush Lib "gdi32" (ByVal hBmp As IntPtr) As IntPtr
     Private Declare Function SetTextColor Lib "gdi32" (ByVal hdc As IntPtr, ByVal crColor As Integer) As UInteger
-    Private Declare Function CreateFont Lib "gdi32" Alias "CreateFontA" (ByVal H As Integer, ByVal W As Integer, ByVal E As Integer, ByVal O As Integer, ByVal p4 As Integer, ByVal I As Integer, ByVal u As Integer, ByVal S As Integer, ByVal C As Integer, ByVal OP As Integer, ByVal CP As Integer, ByVal Q As Integer, ByVal PAF As Integer, ByRef F As String) As Integer
+    Private Declare Function CreateFont Lib "gdi32" Alias "CreateFontA" (ByVal H As Integer, ByVal W As Integer, ByVal E As Integer, ByVal O As Integer, ByVal p4 As Integer, ByVal I As Integer, ByVal u As Integer, ByVal S As Integer, ByVal C As Integer, ByVal OP As Integer, ByVal CP As Integer, ByVal Q As Integer, ByVal PAF As Integer, ByVal F As String) As Integer
     Private Declare Function BitBlt Lib "gdi32" (ByVal hdcDest As System.IntPtr, ByVal nXDest As Int32, ByVal nYDest As Int32, ByVal nWidth As Int32, ByVal nHeight As Int32, ByVal hdcSrc As System.IntPtr, ByVal nXSrc As Int32, ByVal nYSrc As Int32, ByVal dwRop As Integer) As Boolean
     Private Declare Function SetBkColor Lib "gdi32" (ByVal hdc As IntPtr, ByVal crColor As Integer) As UInteger
     Private Declare Function GdiFlush Lib "gdi32" () As Integer
     Private Declare Function CreateDIBSection Lib "gdi32" (ByVal hdc As IntPtr, ByRef pBitmapInfo As BITMAPINFOHEADER, ByVal un As Integer, ByRef lplpVoid As IntPtr, ByVal handle As Integer, ByVal dw As Integer) As System.IntPtr
     Private Declare Function DeleteDC Lib "gdi32" (ByVal hdc As IntPtr) As Integer
-    Private Declare Unicode Function TextOut Lib "gdi32" Alias "TextOutW" (ByVal hdc As IntPtr, ByVal nXStart As Integer, ByVal nYStart As Integer, ByRef lpString As String, ByVal cbString As Integer) As Integer
+    Private Declare Unicode Function TextOut Lib "gdi32" Alias "TextOutW" (ByVal hdc As IntPtr, ByVal nXStart As Integer, ByVal nYStart As Integer, ByVal lpString As String, ByVal cbString As Integer) As Integer
 
     Private Structure POINTAPI
         Public x As Integer
@@ -369,7 +369,7 @@ Partial Public Class FormMain
         subpageList.Dock = DockStyle.Fill
         SplitContainer1.Panel2.Controls.Add(subpageList)
 
-        CommandBars.LoadDesignerBars(Path.Combine(Application.StartupPath, "CommandBars.xml"))
+        CommandBars.LoadDesignerBars(Path.Combine(My.Application.Info.DirectoryPath, "CommandBars.xml"))
         CommandBars.LoadCommandBars(APP_NAME, "Settings", "commandbarlayout")
         mainStatusBar = CommandBars.StatusBar
         For i As Integer = 1 To 6
@@ -618,7 +618,7 @@ Partial Public Class FormMain
         If (e.KeyCode And 65535) = Keys.End AndAlso
             e.Modifiers = Keys.Control Then
             cursorX = 39
-            cursorY = 24
+            cursorY = 23
             e.Handled = True
         End If
 
@@ -1015,7 +1015,7 @@ Partial Public Class FormMain
     ''' string; other text containing http is refused. The first field picks charSet and whether
     ''' black is allowed, the second is decoded into the rows.
     ''' </summary>
-    Private Sub importEditTF(ByVal input As String)
+    Friend Sub importEditTF(ByVal input As String)
 
         Dim p As Integer = input.IndexOf("edit.tf/#")
 

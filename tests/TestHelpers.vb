@@ -10,15 +10,22 @@ Imports System.Threading
 Module TestHelpers
 
     Private uiControl As Control
+    ''' <summary>
+    ''' An exception that the message loop caught; without a handler it would show a modal dialog.
+    ''' </summary>
+    Private loopFailure As Exception
     Private ReadOnly dialogHandlers As New List(Of KeyValuePair(Of Type, Action(Of Form)))
 
     Private Sub startUi()
         If uiControl IsNot Nothing Then Exit Sub
+        ' The program runs from its own folder, where Import image finds image2mode7.exe.
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         Dim ready As New ManualResetEvent(False)
         Dim t As New Thread(Sub()
+                                AddHandler Application.ThreadException, Sub(s, e) loopFailure = e.Exception
                                 uiControl = New Control()
                                 uiControl.CreateControl()
-                                Dim watch As New Timer With {.Interval = 50}
+                                Dim watch As New Windows.Forms.Timer With {.Interval = 50}
                                 AddHandler watch.Tick, AddressOf watchDialogs
                                 watch.Start()
                                 ready.Set()
@@ -38,7 +45,7 @@ Module TestHelpers
             Dim match = dialogHandlers.FirstOrDefault(Function(h) h.Key.IsInstanceOfType(f) AndAlso f.Visible)
             If match.Value IsNot Nothing Then
                 dialogHandlers.Remove(match)
-                match.Value(f)
+                match.Value.Invoke(f)
             End If
         Next
     End Sub
@@ -46,14 +53,17 @@ Module TestHelpers
     Sub Ui(action As Action)
         startUi()
         Dim failure As Exception = Nothing
-        uiControl.Invoke(Sub()
-                             Try
-                                 action()
-                             Catch ex As Exception
-                                 failure = ex
-                             End Try
-                         End Sub)
-        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+        loopFailure = Nothing
+        Dim done = uiControl.BeginInvoke(Sub()
+                                             Try
+                                                 action()
+                                             Catch ex As Exception
+                                                 failure = ex
+                                             End Try
+                                         End Sub)
+        If Not done.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("the UI thread is still busy (a dialog left open?)")
+        If failure Is Nothing Then failure = loopFailure
+        If failure IsNot Nothing Then Throw New Exception(failure.ToString(), failure)
     End Sub
 
     Function Ui(Of T)(f As Func(Of T)) As T
@@ -64,7 +74,7 @@ Module TestHelpers
 
     Function Editor() As FormMain
         Return Ui(Function()
-                      Dim f = My.Forms.FormMain
+                      Dim f = Global.teletexteditor.My.Forms.FormMain
                       If Not f.Visible Then f.Show()
                       Return f
                   End Function)
@@ -72,10 +82,10 @@ Module TestHelpers
 
     Function NewEditor() As FormMain
         Ui(Sub()
-               Dim f = My.Forms.FormMain
+               Dim f = Global.teletexteditor.My.Forms.FormMain
                SetField(f, "m_DataDirty", False)
                f.Close()
-               My.Forms.FormMain = Nothing
+               Global.teletexteditor.My.Forms.FormMain = Nothing
            End Sub)
         Return Editor()
     End Function
