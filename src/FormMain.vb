@@ -1478,7 +1478,7 @@ Partial Public Class FormMain
         Dim g As Graphics = Graphics.FromImage(bmp)
         g.Clear(colorBlack)
 
-        For y = 0 To 24
+        For y = 0 To 23
             For x = 0 To 39
                 If charProps(x, y).mosaic > -1 Then
                     If (isBitSet(charProps(x, y).mosaic, 0)) Then bmp.SetPixel(x * 2 + 0, y * 3 + 0, colorWhite)

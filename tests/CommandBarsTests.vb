@@ -40,11 +40,11 @@ Public Class CommandBarsTests
     <Fact>
     Sub ShortcutRunsOnlyAnEnabledItem()
         Dim f = NewEditor()
-        Ui(Sub() CallPrivate(f, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.A)))
+        CallPrivate(f, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.A))
         Assert.Equal(0, GetField(f, "textStartSelectionX"))
         ' Undo with no history is greyed, so Ctrl+Z leaves the page's rows alone.
         Dim rows = GetField(f, "row")
-        Ui(Sub() CallPrivate(f, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Z)))
+        CallPrivate(f, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.Z))
         Assert.Same(rows, GetField(f, "row"))
     End Sub
 

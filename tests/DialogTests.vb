@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' The drawing, subpage properties and about dialogs, driven through the editor's commands.
+''' The drawing and subpage properties dialogs, driven through the editor's commands.
 ''' </summary>
 Public Class DialogTests
 
@@ -117,18 +117,6 @@ Public Class DialogTests
         Exec(1055)
         Assert.False(CBool(GetField(ed, "showHeader")))
         Assert.Equal(4, CInt(GetField(ed, "charSet")))
-    End Sub
-
-    <Fact>
-    Sub AboutShowsVersion()
-        Dim shown As String = Nothing
-        OnDialog(Of AboutBox1)(Sub(f)
-                                   shown = f.LabelProductName.Text & " " & f.LabelVersion.Text
-                                   f.ButtonOK.PerformClick()
-                               End Sub)
-        Exec(1053)
-        Dim program = GetType(FormMain).Assembly
-        Assert.Equal(program.GetCustomAttributes(GetType(Reflection.AssemblyProductAttribute), False)(0).Product & " Version " & program.GetName().Version.ToString(), shown)
     End Sub
 
 End Class

@@ -63,10 +63,10 @@ Public Class FtpHelpTests
                                      ftp.TextBox4.Text = "pages"
                                      OnMessageBox(Sub(m)
                                                       message = m
-                                                      If m.StartsWith("Error") Then ftp.Button2.PerformClick()
+                                                      If m.StartsWith("Error") Then ftp.BeginInvoke(New Action(AddressOf ftp.Button2.PerformClick))
                                                   End Sub)
-                                     ' Clicked from the message loop, not from inside this handler, so
-                                     ' that the message box it opens is watched too.
+                                     ' Clicked from the message loop, not from inside these handlers, so
+                                     ' that the message box Upload opens is watched and Cancel closes.
                                      ftp.BeginInvoke(New Action(AddressOf ftp.Button1.PerformClick))
                                  End Sub)
             Exec(1030)

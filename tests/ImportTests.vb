@@ -13,8 +13,7 @@ Public Class ImportTests
     Private server As Process
 
     ''' <summary>
-    ''' Writes disc.png, a white disc of diameter 160 centred on a 320 × 240 black picture, and makes
-    ''' the program's folder current, as the start command does.
+    ''' Writes disc.png, a white disc of diameter 160 centred on a 320 × 240 black picture.
     ''' </summary>
     Public Sub New()
         Directory.CreateDirectory(folder)
@@ -23,7 +22,6 @@ Public Class ImportTests
             g.FillEllipse(Brushes.White, 80, 40, 160, 160)
             picture.Save(Path.Combine(folder, "disc.png"), Imaging.ImageFormat.Png)
         End Using
-        Environment.CurrentDirectory = Path.GetDirectoryName(GetType(FormMain).Assembly.Location)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -118,12 +116,12 @@ Public Class ImportTests
     Public Sub AnAddressWithNothingBehindItShowsAnErrorAndAddsNothing()
         Dim editor = NewEditor()
         Dim caption As String = Nothing
+        whenShown("Error", Sub(box)
+                               caption = box.Text
+                               box.Close()
+                           End Sub)
         OnDialog(Of FormWebcam)(Sub(webcam)
                                     webcam.TextBox1.Text = "http://127.0.0.1:" & freePort() & "/disc.png"
-                                    whenShown("Error", Sub(box)
-                                                           caption = box.Text
-                                                           box.Close()
-                                                       End Sub)
                                     webcam.Button1.PerformClick()
                                     webcam.Button2.PerformClick()
                                 End Sub)

@@ -77,7 +77,7 @@ Public Class ShellGdiTests
             For x = 2 To 79
                 Dim c = AscW(row(y \ 3)(x \ 2))
                 Dim sixels = If(c >= 96, c - 64, c - 32)
-                line &= If(c >= 32 AndAlso (sixels >> (y Mod 3 * 2 + x Mod 2) And 1) = 1, "#", " ")
+                line &= If(c >= 32 AndAlso (sixels >> ((y Mod 3) * 2 + x Mod 2) And 1) = 1, "#", " ")
             Next
             Dim strokes = line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Length
             If strokes > 0 AndAlso (runs.Count = 0 OrElse runs.Last() <> strokes) Then runs.Add(strokes)
@@ -103,7 +103,10 @@ Public Class ShellGdiTests
         Next
         Using gif = Image.FromFile(file & ".gif")
             Assert.Equal(3, gif.GetFrameCount(FrameDimension.Time))
-            Assert.Equal(25, BitConverter.ToInt32(gif.GetPropertyItem(&H5100).Value, 8))
+            For i = 0 To 2
+                gif.SelectActiveFrame(FrameDimension.Time, i)
+                Assert.Equal(25, BitConverter.ToInt32(gif.GetPropertyItem(&H5100).Value, 0))
+            Next
         End Using
         IO.File.Delete(file & ".gif")
     End Sub

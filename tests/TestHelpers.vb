@@ -45,13 +45,23 @@ Module TestHelpers
             Dim match = dialogHandlers.FirstOrDefault(Function(h) h.Key.IsInstanceOfType(f) AndAlso f.Visible)
             If match.Value IsNot Nothing Then
                 dialogHandlers.Remove(match)
-                match.Value.Invoke(f)
+                Try
+                    match.Value.Invoke(f)
+                Catch ex As Exception
+                    ' A failing handler closes its dialog, so the command it blocks can end.
+                    loopFailure = ex
+                    f.Close()
+                End Try
             End If
         Next
     End Sub
 
     Sub Ui(action As Action)
         startUi()
+        If Not uiControl.InvokeRequired Then
+            action()
+            Exit Sub
+        End If
         Dim failure As Exception = Nothing
         loopFailure = Nothing
         Dim done = uiControl.BeginInvoke(Sub()
@@ -61,7 +71,7 @@ Module TestHelpers
                                                  failure = ex
                                              End Try
                                          End Sub)
-        If Not done.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("the UI thread is still busy (a dialog left open?)")
+        If Not done.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("the UI thread is still busy (a dialog left open?) " & loopFailure?.ToString())
         If failure Is Nothing Then failure = loopFailure
         If failure IsNot Nothing Then Throw New Exception(failure.ToString(), failure)
     End Sub

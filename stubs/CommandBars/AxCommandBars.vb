@@ -96,6 +96,9 @@ Namespace AxXtremeCommandBars
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 
+        ''' <summary>
+        ''' Nothing to finish, as for BeginInit.
+        ''' </summary>
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
 
@@ -145,6 +148,9 @@ Namespace AxXtremeCommandBars
             If c.Enabled Then c.Execute()
         End Sub
 
+        ''' <summary>
+        ''' Adds the controls that element's children describe to bar, popups with their own.
+        ''' </summary>
         Private Sub LoadControls(bar As CommandBar, element As XElement)
             Dim beginGroup = False
             For Each e In element.Elements()
