@@ -368,6 +368,8 @@ Partial Public Class FormMain
 
         subpageList.Dock = DockStyle.Fill
         SplitContainer1.Panel2.Controls.Add(subpageList)
+        SplitContainer1.FixedPanel = FixedPanel.Panel2
+        SplitContainer1.SplitterDistance = SplitContainer1.Width - 250
 
         CommandBars.LoadDesignerBars(Path.Combine(My.Application.Info.DirectoryPath, "CommandBars.xml"))
         CommandBars.LoadCommandBars(APP_NAME, "Settings", "commandbarlayout")

@@ -95,11 +95,11 @@ static void removeObj(Obj *o)
 	free(o);
 }
 
-/* A DC made here, or the state kept for a GpGraphics* handed over as HDC. */
+/* A DC made here, or the state kept for a GpGraphics* handed over as HDC (any other pointer). */
 static Obj *dcOf(intptr_t hdc)
 {
 	Obj *dc = find(hdc, OBJ_DC);
-	if (dc || !hdc)
+	if (dc || hdc <= lastHandle)
 		return dc;
 	if (graphicsDC.handle != hdc) {
 		memset(&graphicsDC, 0, sizeof graphicsDC);
@@ -145,11 +145,14 @@ typedef struct { int32_t biSize, biWidth, biHeight; } BitmapInfo;
 intptr_t CreateDIBSection(intptr_t hdc, const BitmapInfo *bi, unsigned usage, void **bits, intptr_t section, unsigned offset)
 {
 	int w = bi->biWidth, h = abs(bi->biHeight), i;
-	uint32_t *pixels = malloc((size_t)w * h * 4);
+	uint32_t *pixels;
 	void *bmp = NULL;
+	if (w <= 0 || h <= 0)
+		return 0;
+	pixels = malloc((size_t)w * h * 4);
 	for (i = 0; i < w * h; i++)
 		pixels[i] = 0xFF000000u;
-	if (w <= 0 || h <= 0 || GdipCreateBitmapFromScan0(w, h, w * 4, PIXEL_FORMAT_32BPP_ARGB, pixels, &bmp) != 0) {
+	if (GdipCreateBitmapFromScan0(w, h, w * 4, PIXEL_FORMAT_32BPP_ARGB, pixels, &bmp) != 0) {
 		free(pixels);
 		return 0;
 	}
@@ -160,9 +163,9 @@ intptr_t CreateDIBSection(intptr_t hdc, const BitmapInfo *bi, unsigned usage, vo
 }
 
 /*
- * Selects a bitmap, brush or font and returns the one it replaces. A handle not made here,
+ * Selects a bitmap, brush or font and returns the one it replaces. A pointer not made here,
  * selected into a memory DC, is a GpBitmap* from Bitmap.GetHbitmap: it is adopted, so that
- * DeleteObject frees it as Windows would.
+ * DeleteObject frees it as Windows would. Deleted handles select nothing.
  */
 intptr_t SelectObject(intptr_t hdc, intptr_t h)
 {
@@ -176,7 +179,7 @@ intptr_t SelectObject(intptr_t hdc, intptr_t h)
 	} else if (find(h, OBJ_FONT)) {
 		old = dc->font;
 		dc->font = h;
-	} else if (!dc->graphics) {
+	} else if (!dc->graphics && h > lastHandle) {
 		if (!find(h, OBJ_BITMAP))
 			add(OBJ_BITMAP, h);
 		old = dc->bitmap;
