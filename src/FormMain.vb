@@ -603,6 +603,19 @@ Partial Public Class FormMain
     End Sub
 
     ''' <summary>
+    ''' Arrow keys and Tab would otherwise move the focus or the splitter before any KeyDown is
+    ''' raised, so they are handed to Form1_KeyDown here.
+    ''' </summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        Select Case keyData
+            Case Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.Tab
+                Form1_KeyDown(Me, New KeyEventArgs(keyData))
+                Return True
+        End Select
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
+    ''' <summary>
     ''' Moves the cursor or toggles modes for navigation keys; arrow keys only change the counters,
     ''' and updateCursorPosition at the end wraps them.
     ''' </summary>

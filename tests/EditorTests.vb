@@ -41,7 +41,7 @@ Public Class EditorTests
         Assert.Equal("xHi" & Chr(1), Rows(f)(1).Substring(0, 4))
         Key(f, Keys.End)
         Key(f, Keys.Back)
-        Key(f, Keys.Left)
+        CallPrivate(f, "ProcessCmdKey", New Message(), Keys.Left)
         Assert.Equal("37,1 32", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
         Assert.Equal("Insert", Ui(Function() f.CommandBars.StatusBar.FindPane(3).Text))
         Key(f, Keys.Control Or Keys.End)

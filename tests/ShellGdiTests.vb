@@ -111,4 +111,28 @@ Public Class ShellGdiTests
         IO.File.Delete(file & ".gif")
     End Sub
 
+    <Fact>
+    Sub ImageExportToGifWritesTwoBlinkFrames()
+        Dim ed = NewEditor()
+        Dim file = Path.Combine(Path.GetTempPath(), "shellgdi-" & Guid.NewGuid().ToString("N") & ".gif")
+        ' Mono's save dialog keeps its name box and Save button in private fields of FileDialog.
+        Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(ed.SaveFileDialog1)
+        OnDialog(Of Form)(Sub(f)
+                              CType(field("fileNameComboBox"), ComboBox).Text = file
+                              CType(field("openSaveButton"), Button).PerformClick()
+                          End Sub)
+        Exec(1029)
+        ' 999 ms and 333 ms become 100 and 33 hundredths (CUInt rounds 99.9 up).
+        Using gif = Image.FromFile(file)
+            Assert.Equal(2, gif.GetFrameCount(FrameDimension.Time))
+            For Each i In {0, 1}
+                ' libgdiplus holds the active frame's delay only, GDI+ one delay per frame.
+                gif.SelectActiveFrame(FrameDimension.Time, i)
+                Dim delays = gif.GetPropertyItem(&H5100).Value
+                Assert.Equal({100, 33}(i), BitConverter.ToInt32(delays, If(delays.Length > 4, i * 4, 0)))
+            Next
+        End Using
+        IO.File.Delete(file)
+    End Sub
+
 End Class
