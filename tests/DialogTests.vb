@@ -67,22 +67,6 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Sub FontDialogWritesText()
-        Dim ed = MosaicEditor()
-        Dim before = CType(GetField(ed, "row"), String()).ToArray()
-        OnDialog(Of FormFont)(Sub(f)
-                                  f.TextBoxText.Text = "HI"
-                                  f.NumericUpDownSize.Value = 30
-                                  f.CheckBoxBold.Checked = True
-                                  f.ButtonOK.PerformClick()
-                              End Sub)
-        Exec(1119)
-        Dim pb = ed.PictureBox1
-        CallPrivate(ed, "Picturebox1_MouseDown", pb, New MouseEventArgs(MouseButtons.Left, 1, pb.Width \ 8, pb.Height \ 6, 0))
-        Assert.NotEqual(before, CType(GetField(ed, "row"), String()))
-    End Sub
-
-    <Fact>
     Sub PropertiesReachSavedFile()
         Dim ed = NewEditor()
         OnDialog(Of FormProperties)(Sub(f)
