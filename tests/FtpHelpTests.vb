@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 
 ''' <summary>
 ''' File > Export > FTP against a local FTP server (Debian's python3-pyftpdlib) started here, and the
@@ -10,18 +9,14 @@ Public Class FtpHelpTests
 
     ''' <summary>
     ''' Under Mono a message box is a private Form subclass that keeps its text in msgbox_text. The
-    ''' next one shown is closed and "caption: text" handed to the handler; any other form that
-    ''' reaches the handler first puts it back in line.
+    ''' next one shown is closed and "caption: text" handed to the handler.
     ''' </summary>
     Private Shared Sub OnMessageBox(handler As Action(Of String))
-        OnDialog(Of Form)(Sub(f)
-                              If f.GetType().Name <> "MessageBoxForm" Then
-                                  OnMessageBox(handler)
-                              Else
-                                  handler(f.Text & ": " & CStr(GetField(f, "msgbox_text")))
-                                  f.Close()
-                              End If
-                          End Sub)
+        OnForm(Function(f) f.GetType().Name = "MessageBoxForm",
+               Sub(f)
+                   handler(f.Text & ": " & CStr(GetField(f, "msgbox_text")))
+                   f.Close()
+               End Sub)
     End Sub
 
     ''' <summary>
@@ -34,22 +29,9 @@ Public Class FtpHelpTests
         Dim dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Dim root = Path.Combine(dir, "root")
         Directory.CreateDirectory(Path.Combine(root, "pages"))
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p " & port & " -u tt -P pw -w -d """ & root & """") With {.UseShellExecute = False})
+        Dim port As Integer
+        Dim server = StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p {0} -u tt -P pw -w -d """ & root & """", port)
         Try
-            For i = 1 To 100
-                Try
-                    Using New TcpClient("127.0.0.1", port)
-                    End Using
-                    Exit For
-                Catch ex As SocketException
-                    Threading.Thread.Sleep(100)
-                End Try
-            Next
-
             Dim f = NewEditor()
             CallPrivate(f, "Form1_KeyPress", f, New KeyPressEventArgs("A"c))
             Dim saved = Path.Combine(dir, "P100.tti")

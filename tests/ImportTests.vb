@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 
 ''' <summary>
 ''' Import image (1026) and Import webcam images (1027, FormWebcam), both through image2mode7 run
@@ -33,57 +32,18 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
-    ''' A port nothing listens on at the moment.
-    ''' </summary>
-    Private Function freePort() As Integer
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        freePort = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-    End Function
-
-    ''' <summary>
-    ''' Serves the folder on 127.0.0.1 and returns its base address once the server accepts
-    ''' connections (at most 10 seconds).
+    ''' Serves the folder on 127.0.0.1 and returns its base address.
     ''' </summary>
     Private Function startServer() As String
-        Dim port As Integer = freePort()
-        server = Process.Start(New ProcessStartInfo("python3", "-m http.server --bind 127.0.0.1 " & port) With {
-            .WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardError = True})
-        For i As Integer = 1 To 100
-            Try
-                Using client As New TcpClient("127.0.0.1", port)
-                    Return "http://127.0.0.1:" & port & "/"
-                End Using
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Throw New TimeoutException("python3 -m http.server did not start")
+        Dim port As Integer
+        server = TestHelpers.StartServer("python3", "-m http.server --bind 127.0.0.1 --directory """ & folder & """ {0}", port)
+        Return "http://127.0.0.1:" & port & "/"
     End Function
-
-    ''' <summary>
-    ''' Runs action on the UI thread once a form with this caption shows, for forms that have no
-    ''' public type of their own under Mono (the common file dialog, message boxes).
-    ''' </summary>
-    Private Sub whenShown(caption As String, action As Action(Of Form))
-        Ui(Sub()
-               Dim watch As New Timer With {.Interval = 50}
-               AddHandler watch.Tick, Sub()
-                                          Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.Text = caption)
-                                          If f IsNot Nothing Then
-                                              watch.Dispose()
-                                              action(f)
-                                          End If
-                                      End Sub
-               watch.Start()
-           End Sub)
-    End Sub
 
     <Fact>
     Public Sub ImportImageShowsTheBrightDiscAsMosaics()
         NewEditor()
-        whenShown("Open an Image File", Sub(dialog)
+        OnForm(Function(f) f.Text = "Open an Image File", Sub(dialog)
                                             dialog.ActiveControl.Text = Path.Combine(folder, "disc.png")
                                             CType(dialog.AcceptButton, Button).PerformClick()
                                         End Sub)
@@ -116,12 +76,12 @@ Public Class ImportTests
     Public Sub AnAddressWithNothingBehindItShowsAnErrorAndAddsNothing()
         Dim editor = NewEditor()
         Dim caption As String = Nothing
-        whenShown("Error", Sub(box)
+        OnForm(Function(f) f.Text = "Error", Sub(box)
                                caption = box.Text
                                box.Close()
                            End Sub)
         OnDialog(Of FormWebcam)(Sub(webcam)
-                                    webcam.TextBox1.Text = "http://127.0.0.1:" & freePort() & "/disc.png"
+                                    webcam.TextBox1.Text = "http://127.0.0.1:" & FreePort() & "/disc.png"
                                     webcam.Button1.PerformClick()
                                     webcam.Button2.PerformClick()
                                 End Sub)

@@ -117,17 +117,12 @@ Public Class ShellGdiTests
         Dim file = Path.Combine(Path.GetTempPath(), "shellgdi-" & Guid.NewGuid().ToString("N") & ".gif")
         ' Mono's save dialog keeps its name box and Save button in private fields of FileDialog.
         Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(ed.SaveFileDialog1)
-        ' Its form is a private DialogForm; any other open form puts the handler back in line.
-        Dim handler As Action(Of Form) = Nothing
-        handler = Sub(f)
-                      If f.GetType().Name <> "DialogForm" Then
-                          OnDialog(handler)
-                      Else
-                          CType(field("fileNameComboBox"), ComboBox).Text = file
-                          CType(field("openSaveButton"), Button).PerformClick()
-                      End If
-                  End Sub
-        OnDialog(handler)
+        ' Its form is a private DialogForm.
+        OnForm(Function(f) f.GetType().Name = "DialogForm",
+               Sub(f)
+                   CType(field("fileNameComboBox"), ComboBox).Text = file
+                   CType(field("openSaveButton"), Button).PerformClick()
+               End Sub)
         Exec(1029)
         ' 999 ms and 333 ms become 100 and 33 hundredths (CUInt rounds 99.9 up).
         Using gif = Image.FromFile(file)

@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
 
@@ -14,7 +16,7 @@ Module TestHelpers
     ''' An exception that the message loop caught; without a handler it would show a modal dialog.
     ''' </summary>
     Private loopFailure As Exception
-    Private ReadOnly dialogHandlers As New List(Of KeyValuePair(Of Type, Action(Of Form)))
+    Private ReadOnly dialogHandlers As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
 
     Private Sub startUi()
         If uiControl IsNot Nothing Then Exit Sub
@@ -38,20 +40,24 @@ Module TestHelpers
     End Sub
 
     ''' <summary>
-    ''' Hands each open form that a registered handler waits for to that handler, once.
+    ''' Hands each open form that a registered handler waits for to that handler, once. The
+    ''' handler runs from the message loop rather than inside this tick, so a dialog that it opens
+    ''' in turn is watched too.
     ''' </summary>
     Private Sub watchDialogs(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            Dim match = dialogHandlers.FirstOrDefault(Function(h) h.Key.IsInstanceOfType(f) AndAlso f.Visible)
+            Dim match = dialogHandlers.FirstOrDefault(Function(h) f.Visible AndAlso h.Key(f))
             If match.Value IsNot Nothing Then
                 dialogHandlers.Remove(match)
-                Try
-                    match.Value.Invoke(f)
-                Catch ex As Exception
-                    ' A failing handler closes its dialog, so the command it blocks can end.
-                    loopFailure = ex
-                    f.Close()
-                End Try
+                uiControl.BeginInvoke(Sub()
+                                          Try
+                                              match.Value.Invoke(f)
+                                          Catch ex As Exception
+                                              ' A failing handler closes its dialog, so the command it blocks can end.
+                                              loopFailure = ex
+                                              f.Close()
+                                          End Try
+                                      End Sub)
             End If
         Next
     End Sub
@@ -106,8 +112,46 @@ Module TestHelpers
     End Sub
 
     Sub OnDialog(Of T As Form)(handler As Action(Of T))
-        Ui(Sub() dialogHandlers.Add(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) handler(CType(f, T)))))
+        OnForm(Function(f) TypeOf f Is T, Sub(f) handler(CType(f, T)))
     End Sub
+
+    ''' <summary>
+    ''' The same for a form that only a test of its own can tell, such as Mono's private file
+    ''' dialog and message box forms (by type name or caption).
+    ''' </summary>
+    Sub OnForm(match As Func(Of Form, Boolean), handler As Action(Of Form))
+        Ui(Sub() dialogHandlers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(match, handler)))
+    End Sub
+
+    ''' <summary>
+    ''' A port of 127.0.0.1 that nothing listens on at the moment.
+    ''' </summary>
+    Function FreePort() As Integer
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+    End Function
+
+    ''' <summary>
+    ''' Starts a local server program whose arguments take the port as {0}, and returns once it
+    ''' accepts connections (at most 10 seconds).
+    ''' </summary>
+    Function StartServer(program As String, arguments As String, ByRef port As Integer) As Process
+        port = FreePort()
+        Dim server = Process.Start(New ProcessStartInfo(program, String.Format(arguments, port)) With {.UseShellExecute = False})
+        For i As Integer = 1 To 100
+            Try
+                Using New TcpClient("127.0.0.1", port)
+                End Using
+                Return server
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        server.Kill()
+        Throw New TimeoutException(program & " did not start")
+    End Function
 
     Private Const anyMember As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
