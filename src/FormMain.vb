@@ -145,7 +145,7 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' State of the current mouse gesture. With no tool the snap unit is one cell (canvas width/40,
-    ''' height/24); setupBeforeDrawing switches it to one mosaic pixel (width/80, height/72), so
+    ''' height/25); setupBeforeDrawing switches it to one mosaic pixel (width/80, height/75), so
     ''' selectedRect and mouseDownPos are canvas pixels snapped to whichever grid is active.
     ''' </summary>
     Public Structure dragRectangle
@@ -715,7 +715,7 @@ Partial Public Class FormMain
 
         currentDrag.drawDrag = True
         currentDrag.snapWidth = PictureBox1.Width / 40
-        currentDrag.snapHeight = PictureBox1.Height / 24
+        currentDrag.snapHeight = PictureBox1.Height / 25
         currentDrag.selectedRect = New Rectangle(0, rowHeight, PictureBox1.Width - 1, PictureBox1.Height - rowHeight - 1)
         drawPage()
 
@@ -1392,10 +1392,10 @@ Partial Public Class FormMain
         'control code?
         If e.Button = MouseButtons.Left And Control.ModifierKeys = Keys.Shift Then
 
-            ' Cell from the canvas divided into 40 columns and 24 rows, clamped to columns 0–39
+            ' Cell from the canvas divided into 40 columns and 25 rows, clamped to columns 0–39
             ' and rows 0–23.
             snapX = CInt(Fix(e.Location.X / CSng(PictureBox1.Width / 40)))
-            snapY = CInt(Fix(e.Location.Y / CSng(PictureBox1.Height / 24)))
+            snapY = CInt(Fix(e.Location.Y / CSng(PictureBox1.Height / 25)))
 
             snapY = Math.Max(0, snapY)
             snapY = Math.Min(23, snapY)
@@ -1418,7 +1418,7 @@ Partial Public Class FormMain
             If drawType = "" Then 'What are we trying to do?
                 ' Without a tool, drags snap to whole cells.
                 currentDrag.snapWidth = PictureBox1.Width / 40
-                currentDrag.snapHeight = PictureBox1.Height / 24
+                currentDrag.snapHeight = PictureBox1.Height / 25
             Else
                 ' A zero-size cursor box keeps it out of the way while a tool is in use.
                 PictureBox2.Width = 0
@@ -1462,14 +1462,14 @@ Partial Public Class FormMain
     End Sub
 
     ''' <summary>
-    ''' Arms a drawing tool: the snap switches to mosaic pixels (canvas width/80, height/72), the
+    ''' Arms a drawing tool: the snap switches to mosaic pixels (canvas width/80, height/75), the
     ''' cursor box shrinks to one pixel, and the rows, cell properties and an 80×72 pixel picture
     ''' are saved as the baseline that draw restores before each preview.
     ''' </summary>
     Private Sub setupBeforeDrawing()
 
         currentDrag.snapWidth = PictureBox1.Width / 80
-        currentDrag.snapHeight = PictureBox1.Height / 72
+        currentDrag.snapHeight = PictureBox1.Height / 75
 
         PictureBox2.Width = currentDrag.snapWidth
         PictureBox2.Height = currentDrag.snapHeight
@@ -1533,7 +1533,7 @@ Partial Public Class FormMain
                     canvasPoint = PictureBox1.PointToClient(Control.MousePosition)
 
                     snapX = CInt(Fix(canvasPoint.X / CSng(PictureBox1.Width / 40)))
-                    snapY = CInt(Fix(canvasPoint.Y / CSng(PictureBox1.Height / 24)))
+                    snapY = CInt(Fix(canvasPoint.Y / CSng(PictureBox1.Height / 25)))
 
                     snapY = Math.Max(0, snapY)
                     snapY = Math.Min(23, snapY)
@@ -2938,7 +2938,7 @@ Partial Public Class FormMain
 
             currentDrag.drawDrag = True
             currentDrag.snapWidth = PictureBox1.Width / 40
-            currentDrag.snapHeight = PictureBox1.Height / 24
+            currentDrag.snapHeight = PictureBox1.Height / 25
             currentDrag.selectedRect.X = CInt(currentDrag.snapWidth * startCursor)
             currentDrag.selectedRect.Y = CInt(Fix(e.Location.Y / currentDrag.snapHeight) * currentDrag.snapHeight)
             currentDrag.selectedRect.Width = CInt(currentDrag.snapWidth * (endCursor - startCursor))

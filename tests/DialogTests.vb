@@ -25,7 +25,7 @@ Public Class DialogTests
     ''' </summary>
     Private Sub Drag(ed As FormMain, from As Point, [to] As Point)
         Dim pb = ed.PictureBox1
-        Dim at = Function(p As Point) New Point(CInt((p.X + 0.5) * pb.Width / 80), CInt((p.Y + 0.5) * pb.Height / 72))
+        Dim at = Function(p As Point) New Point(CInt((p.X + 0.5) * pb.Width / 80), CInt((p.Y + 0.5) * pb.Height / 75))
         CallPrivate(ed, "Picturebox1_MouseDown", pb, New MouseEventArgs(MouseButtons.Left, 1, at(from).X, at(from).Y, 0))
         Ui(Sub() Cursor.Position = pb.PointToScreen(at([to])))
         CallPrivate(ed, "Picturebox1_MouseMove", pb, New MouseEventArgs(MouseButtons.Left, 0, at([to]).X, at([to]).Y, 0))

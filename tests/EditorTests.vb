@@ -65,20 +65,24 @@ Public Class EditorTests
     <Fact>
     Public Sub DragSelectCopyAndPaste()
         Dim f = NewEditor()
-        Type(f, "abcd")
+        Ui(Sub() Rows(f)(20) = "abcd" & Space(36))
         Dim cw = CInt(GetField(f, "columnWidth")), rh = CInt(GetField(f, "rowHeight"))
-        Dim pageHeight = Ui(Function() f.PictureBox1.Height)
-        ' drag from cell (1,1) to cell (2,1) selects "bc"
-        CallPrivate(f, "Picturebox1_MouseDown", f, New MouseEventArgs(MouseButtons.Left, 1, cw + 2, pageHeight \ 24 + 2, 0))
-        CallPrivate(f, "Picturebox1_MouseMove", f, New MouseEventArgs(MouseButtons.Left, 0, 3 * cw - 2, pageHeight \ 24 + 4, 0))
-        CallPrivate(f, "Picturebox1_MouseUp", f, New MouseEventArgs(MouseButtons.Left, 1, 3 * cw - 2, pageHeight \ 24 + 4, 0))
+        ' drag from cell (1,20) to cell (2,20) selects "bc"; MouseMove reads the pointer itself
+        Dim [to] As New Point(3 * cw - 2, 21 * rh - 2)
+        CallPrivate(f, "Picturebox1_MouseDown", f, New MouseEventArgs(MouseButtons.Left, 1, cw + 2, 20 * rh + 2, 0))
+        Ui(Sub() Cursor.Position = f.PictureBox1.PointToScreen([to]))
+        CallPrivate(f, "Picturebox1_MouseMove", f, New MouseEventArgs(MouseButtons.Left, 0, [to].X, [to].Y, 0))
+        CallPrivate(f, "Picturebox1_MouseUp", f, New MouseEventArgs(MouseButtons.Left, 1, [to].X, [to].Y, 0))
         Exec(57634)
-        Ui(Sub() SetField(f, "cursorX", 10))
+        Ui(Sub()
+               SetField(f, "cursorX", 10)
+               SetField(f, "cursorY", 20)
+           End Sub)
         Exec(57637)
-        Assert.Equal("bc", Rows(f)(1).Substring(10, 2))
+        Assert.Equal("bc", Rows(f)(20).Substring(10, 2))
         Exec(1034)
         Exec(57635)
-        Assert.Equal(Space(40), Rows(f)(1))
+        Assert.Equal(Space(40), Rows(f)(20))
     End Sub
 
     <Fact>

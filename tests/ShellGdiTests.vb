@@ -31,7 +31,7 @@ Public Class ShellGdiTests
     ''' </summary>
     Private Shared Sub Click(ed As FormMain, x As Integer, y As Integer)
         Dim pb = ed.PictureBox1
-        CallPrivate(ed, "Picturebox1_MouseDown", pb, New MouseEventArgs(MouseButtons.Left, 1, CInt((x + 0.5) * pb.Width / 80), CInt((y + 0.5) * pb.Height / 72), 0))
+        CallPrivate(ed, "Picturebox1_MouseDown", pb, New MouseEventArgs(MouseButtons.Left, 1, CInt((x + 0.5) * pb.Width / 80), CInt((y + 0.5) * pb.Height / 75), 0))
     End Sub
 
     <Fact>
