@@ -116,7 +116,7 @@ Partial Public Class FormMain
     ''' <summary>
     ''' History of whole-page snapshots, each taken with ArrayCopyRow after an edit; only row text
     ''' is recorded, not subpage properties or the character set, and loadData and a subpage switch
-    ''' clear it.
+    ''' clear it, leaving the page then in view as its first item.
     ''' </summary>
     Private urc As New UndoRedoClass(Of String())
     ''' <summary>
@@ -860,8 +860,8 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' Normalises the cursor after any move and positions the cursor box PictureBox2 over its cell.
-    ''' Only a single step over an edge wraps: column -1 goes to 39 of the row above and 40 to
-    ''' column 0 of the row below, while row -1 becomes 23 and row 24 becomes 1.
+    ''' Column -1 goes to 39 of the row above and 40 or beyond (Tab moves 5) to column 0 of the row
+    ''' below, while row -1 becomes 23 and row 24 becomes 1.
     ''' </summary>
     Private Sub updateCursorPosition()
 
@@ -873,7 +873,7 @@ Partial Public Class FormMain
             cursorX = 39
         End If
 
-        If cursorX = 40 Then
+        If cursorX >= 40 Then
             cursorY = cursorY + 1
             cursorX = 0
         End If
@@ -1218,8 +1218,13 @@ Partial Public Class FormMain
 
         Next
 
-        ' Shell execution opens the link in the default browser.
-        System.Diagnostics.Process.Start("http://edit.tf/#" & s)
+        ' Shell execution opens the link in the default browser; Mono on Linux cannot, so there
+        ' xdg-open is handed the link.
+        Try
+            System.Diagnostics.Process.Start("http://edit.tf/#" & s)
+        Catch ex As System.ComponentModel.Win32Exception
+            System.Diagnostics.Process.Start("xdg-open", "http://edit.tf/#" & s)
+        End Try
 
     End Sub
 
@@ -1408,6 +1413,7 @@ Partial Public Class FormMain
             disableTimers()
             drawPage()
             enableTimers()
+            updateUndoBufferAfterOperation()
 
             Exit Sub
         End If
@@ -1432,6 +1438,8 @@ Partial Public Class FormMain
                     currentDrag.selectedRect.X = e.Location.X
                     currentDrag.selectedRect.Y = e.Location.Y
                     draw()
+                    ' The text tool disarms itself in draw2, so MouseUp will not record it.
+                    If drawType = "" Then updateUndoBufferAfterOperation()
 
                     If drawType = "text" Then
                         updateCursorPosition()
@@ -1545,6 +1553,7 @@ Partial Public Class FormMain
                     disableTimers()
                     drawPage()
                     enableTimers()
+                    updateUndoBufferAfterOperation()
 
                     Exit Sub
                 End If
@@ -1790,8 +1799,16 @@ Partial Public Class FormMain
         Else
             Select Case MessageBox.Show("The data has been modified. Do you want to save the changes?", "Save Changes?", MessageBoxButtons.YesNoCancel)
                 Case Windows.Forms.DialogResult.Yes
-                    ' Save the data and return true.
-                    SaveData(m_FileName)
+                    ' Save the data and return true; a page never saved asks for a name as Save
+                    ' does, and cancelling that stops the caller.
+                    Dim saveName As String = m_FileName
+                    If saveName Is Nothing Then
+                        SaveFileDialog1.FileName = OpenFileDialog1.FileName
+                        SaveFileDialog1.Filter = "TTI Files (*)|*.tti"
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Return False
+                        saveName = SaveFileDialog1.FileName
+                    End If
+                    SaveData(saveName)
 
                     ' If the save did not succeed, m_DataDirty is still True and the caller is
                     ' stopped.
@@ -2063,6 +2080,10 @@ Partial Public Class FormMain
             updateCursorPosition()
             clearSelection()
             urc.Clear()
+            ' The page as switched to is the first item, so Undo walks back to it and no further.
+            urc.AddItem(ArrayCopyRow())
+            undoEnabled = urc.CanUndo
+            redoEnabled = urc.CanRedo
 
         End If
 
@@ -2223,7 +2244,6 @@ Partial Public Class FormMain
         Dim p = renderer.generateBitmap(row, 16, charSet, False, True, True, False, allowBlack, False, Nothing)
         e.Graphics.DrawImage(p, Convert.ToSingle(e.PageBounds.Width - p.Width) / 2, Convert.ToSingle(e.PageBounds.Height - p.Height) / 2, CSng(p.Width), CSng(p.Height))
         e.Graphics.DrawString(APP_NAME, New Font("Arial", 16), Brushes.Black, 95, 70)
-        e.Graphics.Dispose()
         p.Dispose()
 
     End Sub
@@ -2471,10 +2491,13 @@ Partial Public Class FormMain
         disableTimers()
 
         setupBeforeDrawing()
+        ' Fill takes no size; the pixel brush gets its own back after the dialog.
+        Dim pixelThickness As Integer = patternDialogReturns.thickness
         patternDialogReturns.thickness = -1
 
         Dim returnValue As DialogResult = FormPattern.ShowDialog()
         FormPattern.Dispose()
+        patternDialogReturns.thickness = pixelThickness
 
         enableTimers()
 
@@ -2569,11 +2592,12 @@ Partial Public Class FormMain
     ''' <summary>
     ''' Repeats the current shape on every subpage after the first, each with its own mosaic cells
     ''' and a dash offset lowered by the subpage index, then stores the rows and a new thumbnail.
-    ''' charProps is left holding the last subpage's cells until the next drawPage.
+    ''' charProps is given back the current subpage's cells at the end.
     ''' </summary>
     Private Sub drawAnimation()
 
         disableTimers()
+        Dim currentCharProps = charProps
 
         For i As Integer = 1 To subpageList.count() - 1
 
@@ -2616,6 +2640,7 @@ Partial Public Class FormMain
             g.Dispose()
 
         Next
+        charProps = currentCharProps
         enableTimers()
 
     End Sub
@@ -2796,7 +2821,7 @@ Partial Public Class FormMain
                     Case 0
                         a = a & Space(len2 - len1 + 1)
                     Case 1
-                        a = a.PadLeft(CInt(((len2 - len1) / 2) + len1)).PadRight(len2)
+                        a = a.PadLeft(CInt(((len2 - len1) / 2) + len1)).PadRight(len2 + 1)
                     Case 2
                         a = Space(len2 - len1 + 1) & a
                 End Select
@@ -2832,26 +2857,28 @@ Partial Public Class FormMain
 
             Dim g As Graphics = Graphics.FromImage(bmp)
             Dim p As New Pen(colorBlack)
+            ' Overlapping copies within one bitmap are not safe, so the shifts read from a copy.
+            Dim sourceBMP As New Bitmap(bmp)
             Select Case param
 
                 Case 0  'Left
-                    ' The bitmap is drawn onto itself one pixel over, then the edge left behind is
-                    ' cleared with a black line.
-                    g.DrawImage(bmp, x, y, New RectangleF(x + 1, y, w - 1, h), Drawing.GraphicsUnit.Pixel)
+                    ' The copy is drawn onto the bitmap one pixel over, then the edge left behind
+                    ' is cleared with a black line, which lights both its end points.
+                    g.DrawImage(sourceBMP, x, y, New RectangleF(x + 1, y, w - 1, h), Drawing.GraphicsUnit.Pixel)
                     w = w - 1
-                    g.DrawLine(p, x + w, y, x + w, y + h)
+                    g.DrawLine(p, x + w, y, x + w, y + h - 1)
                 Case 1 'Up
-                    g.DrawImage(bmp, x, y, New RectangleF(x, y + 1, w, h - 1), Drawing.GraphicsUnit.Pixel)
+                    g.DrawImage(sourceBMP, x, y, New RectangleF(x, y + 1, w, h - 1), Drawing.GraphicsUnit.Pixel)
                     h = h - 1
-                    g.DrawLine(p, x, y + h, x + w, y + h)
+                    g.DrawLine(p, x, y + h, x + w - 1, y + h)
                 Case 2 'Right
-                    g.DrawImage(bmp, x + 1, y, New RectangleF(x, y, w - 1, h), Drawing.GraphicsUnit.Pixel)
+                    g.DrawImage(sourceBMP, x + 1, y, New RectangleF(x, y, w - 1, h), Drawing.GraphicsUnit.Pixel)
                     w = w - 1
-                    g.DrawLine(p, x, y, x, y + h)
+                    g.DrawLine(p, x, y, x, y + h - 1)
                 Case 3 'Down
-                    g.DrawImage(bmp, x, y + 1, New RectangleF(x, y, w, h - 1), Drawing.GraphicsUnit.Pixel)
+                    g.DrawImage(sourceBMP, x, y + 1, New RectangleF(x, y, w, h - 1), Drawing.GraphicsUnit.Pixel)
                     h = h - 1
-                    g.DrawLine(p, x, y, x + w, y)
+                    g.DrawLine(p, x, y, x + w - 1, y)
                 Case 4 'Invert
                     ' Inversion turns exact white into black and any other colour into white.
                     For i As Integer = x To x + w - 1
@@ -2870,6 +2897,7 @@ Partial Public Class FormMain
 
             g.Dispose()
             p.Dispose()
+            sourceBMP.Dispose()
 
             bitmapToTeletext(bmp, row)
             drawPage()
@@ -3268,6 +3296,8 @@ Partial Public Class FormMain
             Case 1031
 
                 disableTimers()
+                ' Preview and Print each set their own controller, which the other leaves behind.
+                PrintDocument1.PrintController = New System.Drawing.Printing.PreviewPrintController
                 PrintPreviewDialog1.Document = PrintDocument1
                 PrintPreviewDialog1.ShowDialog()
                 enableTimers()
@@ -3311,6 +3341,7 @@ Partial Public Class FormMain
                     ' The dialog's text replaces row 23 as a whole.
                     row(23) = fastextDialogReturns.line
                     drawPage()
+                    updateUndoBufferAfterOperation()
                 End If
 
             Case 1041
@@ -3723,13 +3754,13 @@ Partial Public Class FormMain
 
                     If returnValue = DialogResult.OK Then
 
-                        ' Rows are blanked before the subpage list is rebuilt so the new subpage
-                        ' starts empty; importEditTF then decodes the dialog's string into the
-                        ' rows, and its drawPage copies them into that subpage.
+                        ' Rows are blanked and importEditTF decodes the dialog's string into them
+                        ' before the subpage list is rebuilt from them, so the new subpage, and
+                        ' the undo history that selecting it starts, begin with the template.
                         clearScreen()
-                        clearAndAddEmptyPage()
-
                         importEditTF(newDialogReturns.edittf)
+
+                        clearAndAddEmptyPage()
 
                         ' importEditTF marked the page dirty; the flags are reset so the new page
                         ' starts unnamed but unchanged.
@@ -3797,6 +3828,7 @@ Partial Public Class FormMain
             Case 57607
 
                 disableTimers()
+                PrintDocument1.PrintController = New System.Drawing.Printing.StandardPrintController
                 PrintDialog1.Document = PrintDocument1
                 If PrintDialog1.ShowDialog() = DialogResult.OK Then PrintDocument1.Print()
                 enableTimers()

@@ -42,7 +42,6 @@ Public Class FormPattern
 
         FormMain.patternDialogReturns.bitsBrush = bits
         FormMain.patternDialogReturns.patternArray = patArray
-        ' After Fill… the disabled box holds 1, so a later Pixel… finds a usable size.
         FormMain.patternDialogReturns.thickness = CInt(NumericUpDownSize.Value)
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub

@@ -287,7 +287,7 @@ Public Class FormT42
         OpenFileDialog1.Multiselect = True
         OpenFileDialog1.Filter = "T42 Files|*.t42"
 
-        ' Cancelling reaches End, which ends the whole application, not just this form.
+        ' Cancelling closes only this form.
         If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
             Me.Text = OpenFileDialog1.FileNames(0)
@@ -407,7 +407,7 @@ Public Class FormT42
             formLoaded = True
 
         Else
-            End
+            Me.Close()
         End If
 
     End Sub
@@ -460,7 +460,8 @@ Public Class FormT42
     End Sub
 
     Private Sub Form2_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        db.Dispose()
+        ' db is opened only once files were chosen.
+        If Not IsNothing(db) Then db.Dispose()
     End Sub
 
     ''' <summary>
