@@ -49,6 +49,17 @@ Public Class CommandBarsTests
     End Sub
 
     <Fact>
+    Sub EachItemOfTheDrawAndPageMenusHasItsOwnLetter()
+        Dim f = NewEditor()
+        Dim letter = Function(caption As String) Char.ToUpper(caption(caption.IndexOf("&") + 1))
+        Dim draw = Ui(Function() f.MainMenuStrip.Items.Cast(Of ToolStripMenuItem).First(Function(m) m.Text = "&Draw").DropDownItems.OfType(Of ToolStripMenuItem).Select(Function(i) letter(i.Text)).ToList())
+        Dim page = f.CommandBars.DesignerControls.Find(, 1125).CommandBar.Controls.Cast(Of XtremeCommandBars.CommandBarControl).Select(Function(c) letter(c.Caption)).ToList()
+        For Each letters In {draw, page}
+            Assert.Equal(letters.Count, letters.Distinct().Count())
+        Next
+    End Sub
+
+    <Fact>
     Sub SavedFileReopensFromRecentFilesAfterRestart()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "recent-" & Guid.NewGuid().ToString("N") & ".tti")
         CallPrivate(NewEditor(), "SaveData", path)

@@ -1,7 +1,8 @@
 Imports System.IO
 
 ''' <summary>
-''' The drawing and subpage properties dialogs, driven through the editor's commands.
+''' The drawing and subpage properties dialogs, driven through the editor's commands, and the
+''' mosaic moves that work on the same pixels.
 ''' </summary>
 Public Class DialogTests
 
@@ -64,6 +65,84 @@ Public Class DialogTests
         Dim row() As String = GetField(ed, "row")
         Assert.Equal("ff", row(11).Substring(19, 2))
         Assert.Equal("99", row(12).Substring(19, 2))
+    End Sub
+
+    <Fact>
+    Sub PixelBrushKeepsItsSizeAfterFillArea()
+        Dim ed = MosaicEditor()
+        OnDialog(Of FormPattern)(Sub(f)
+                                     f.NumericUpDownSize.Value = 3
+                                     f.ButtonOK.PerformClick()
+                                 End Sub)
+        Exec(1115)
+        OnDialog(Of FormPattern)(Sub(f) f.ButtonCancel.PerformClick())
+        Exec(1120)
+        ' The pixel tool is still armed: its 3-pixel brush at (40, 36) covers pixels 39–41 by
+        ' 35–37, so cell 20 of row 12 gets its top two sixel rows.
+        Drag(ed, New Point(30, 30), New Point(40, 36))
+        Assert.Equal("/"c, CType(GetField(ed, "row"), String())(12)(20))
+        Dim size As Decimal = 0
+        OnDialog(Of FormPattern)(Sub(f)
+                                     If f.NumericUpDownSize.Enabled Then size = f.NumericUpDownSize.Value
+                                     f.ButtonCancel.PerformClick()
+                                 End Sub)
+        Exec(1115)
+        Assert.Equal(3D, size)
+    End Sub
+
+    <Fact>
+    Sub StrokeAfterAnAnimatedLineAddsToThePage()
+        Dim ed = MosaicEditor()
+        Exec(1043)
+        Exec(1043)
+        Exec(1056)
+        Exec(1056)
+        Exec(1109)
+        Drag(ed, New Point(10, 16), New Point(70, 16))
+        OnDialog(Of FormLine)(Sub(f)
+                                  f.TextBoxPattern.Text = "1100"
+                                  f.CheckBoxAnimated.Checked = True
+                                  f.ButtonOK.PerformClick()
+                              End Sub)
+        Exec(1116)
+        Drag(ed, New Point(10, 31), New Point(70, 31))
+        Dim before = CType(GetField(ed, "row"), String()).Clone()
+        Drag(ed, New Point(10, 46), New Point(70, 46))
+        Dim row() As String = GetField(ed, "row")
+        ' The plain line on row 5 and the dashed one on row 10 stay as they were.
+        Assert.Equal(before(5), row(5))
+        Assert.Equal(before(10), row(10))
+        Assert.NotEqual(before(5), ChrW(23) & Space(39))
+        Assert.NotEqual(before(15), row(15))
+    End Sub
+
+    ''' <summary>
+    ''' Rows 1–3 in white graphics, solid but for cells 2–5 of rows 1 and 2, which hold a
+    ''' chequerboard of sixels ("f" on row 1, "9" on row 2). Each move of that selection shifts the
+    ''' chequerboard one pixel, which turns it over, and clears the edge left behind; the solid
+    ''' cells around it stay whole.
+    ''' </summary>
+    <Fact>
+    Sub MosaicMovesShiftOnlyTheSelectedSixels()
+        Dim ed = NewEditor()
+        Dim row() As String = GetField(ed, "row")
+        Drag(ed, New Point(4, 3), New Point(11, 8))
+        ' command, rows 1 and 2 of cells 2–5 afterwards, and a solid cell beside the cleared edge
+        For Each m In {(1071, "9991", "fff$", New Point(5, 3)), (1072, "9999", "&&&&", New Point(6, 2)),
+                       (1073, "(999", "bfff", New Point(2, 3)), (1074, "8888", "ffff", New Point(6, 1))}
+            Ui(Sub()
+                   For i = 1 To 3
+                       row(i) = ChrW(23) & StrDup(39, ChrW(127))
+                   Next
+                   Mid(row(1), 3, 4) = "ffff"
+                   Mid(row(2), 3, 4) = "9999"
+               End Sub)
+            CallPrivate(ed, "drawPage")
+            Exec(m.Item1)
+            Assert.Equal(m.Item2, row(1).Substring(2, 4))
+            Assert.Equal(m.Item3, row(2).Substring(2, 4))
+            Assert.Equal(ChrW(127), row(m.Item4.Y)(m.Item4.X))
+        Next
     End Sub
 
     <Fact>

@@ -2,7 +2,8 @@ Imports System.IO
 
 ''' <summary>
 ''' The editing jobs that FormMain's start-up joins: typing and control codes, undo and redo,
-''' selection with copy and paste, drag and drop, settings kept over a restart, printing.
+''' selection with copy and paste, drag and drop, settings kept over a restart, saving before
+''' discarding, export to edit.tf, printing.
 ''' </summary>
 Public Class EditorTests
 
@@ -44,6 +45,9 @@ Public Class EditorTests
         CallPrivate(f, "ProcessCmdKey", New Message(), Keys.Left)
         Assert.Equal("37,1 32", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
         Assert.Equal("Insert", Ui(Function() f.CommandBars.StatusBar.FindPane(3).Text))
+        ' Tab from column 37 passes the row's end and wraps to the next row.
+        CallPrivate(f, "ProcessCmdKey", New Message(), Keys.Tab)
+        Assert.StartsWith("0,2 ", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
         Key(f, Keys.Control Or Keys.End)
         Assert.StartsWith("39,23", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
     End Sub
@@ -60,6 +64,71 @@ Public Class EditorTests
         Type(f, "X")
         Exec(57643)
         Assert.Equal("a  ", Rows(f)(1).Substring(0, 3))
+    End Sub
+
+    <Fact>
+    Public Sub UndoStopsAtThePageStartedWithOrSwitchedTo()
+        Dim f = NewEditor()
+        Type(f, "AB")
+        Exec(57643)
+        Exec(57643)
+        Assert.Equal(Space(40), Rows(f)(1))
+        Assert.False(CBool(GetField(f, "undoEnabled")))
+        Type(f, "C")
+        ' A new subpage, a copy of this one, starts the history again.
+        Exec(1043)
+        Exec(57643)
+        Assert.Equal("  C", Rows(f)(1).Substring(0, 3))
+        Assert.False(CBool(GetField(f, "undoEnabled")))
+    End Sub
+
+    <Fact>
+    Public Sub FastextLabelsMarkThePageAndCanBeUndone()
+        Dim f = NewEditor()
+        OnDialog(Of FormFastext)(Sub(d)
+                                     d.TextBox1.Text = "Index"
+                                     d.Button1.PerformClick()
+                                 End Sub)
+        Exec(1035)
+        Assert.Contains("Index", Rows(f)(23))
+        Assert.Equal("tt-edit*[]", Ui(Function() f.Text))
+        Exec(57643)
+        Assert.Equal(Space(40), Rows(f)(23))
+    End Sub
+
+    <Fact>
+    Public Sub AlignCenterFillsTheWholeSelection()
+        Dim f = NewEditor()
+        Ui(Sub() Rows(f)(5) = "Mixed Case Text".PadRight(40))
+        Exec(1034)
+        Exec(1070)
+        Exec(1069)
+        Assert.Equal(Space(12) & "Mixed Case Text" & Space(13), Rows(f)(5))
+    End Sub
+
+    <Fact>
+    Public Sub SaveChangesYesAsksForANameForAnUnsavedPage()
+        Dim f = NewEditor()
+        Type(f, "A")
+        Dim file = Path.Combine(Path.GetTempPath(), "yes-" & Guid.NewGuid().ToString("N") & ".tti")
+        ' Mono's save dialog keeps its name box and Save button in private fields of FileDialog.
+        Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f.SaveFileDialog1)
+        For Each name In {Nothing, file}
+            OnForm(Function(m) m.Text = "Save Changes?", Sub(m) m.DialogResult = DialogResult.Yes)
+            OnForm(Function(d) d.GetType().Name = "DialogForm",
+                   Sub(d)
+                       If name Is Nothing Then
+                           d.Close()
+                       Else
+                           CType(field("fileNameComboBox"), ComboBox).Text = name
+                           CType(field("openSaveButton"), Button).PerformClick()
+                       End If
+                   End Sub)
+            ' A cancelled name stops the caller; a given one saves there first.
+            Assert.Equal(name IsNot Nothing, CBool(CallPrivate(f, "DataSafe")))
+        Next
+        Assert.Contains("OL,1,A" & Space(39), IO.File.ReadAllLines(file))
+        IO.File.Delete(file)
     End Sub
 
     <Fact>
@@ -102,6 +171,49 @@ Public Class EditorTests
         Dim hash = String.Concat(Enumerable.Range(0, 1167).Select(Function(i) alphabet(Convert.ToInt32(bits.Substring(i * 6, 6), 2))))
         CallPrivate(f, "Form1_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "http://edit.tf/#0:" & hash), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.StartsWith("OK", Rows(f)(2))
+    End Sub
+
+    <Fact>
+    Public Sub ExportToEditTfHandsTheLinkToXdgOpen()
+        Dim f = NewEditor()
+        Type(f, "Sent")
+        ' An xdg-open first on PATH that writes down the link it is given.
+        Dim dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim link = Path.Combine(dir, "link")
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, "xdg-open"), "#!/bin/sh" & vbLf & "printf %s ""$1"" > """ & link & ".part"" && mv """ & link & ".part"" """ & link & """" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(dir, "xdg-open")).WaitForExit()
+        Dim searchPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & searchPath)
+        Try
+            Exec(1028)
+            For i = 1 To 100
+                If File.Exists(link) Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            f = NewEditor()
+            CallPrivate(f, "importEditTF", File.ReadAllText(link))
+            Assert.StartsWith("Sent", Rows(f)(1))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PrintPreviewAfterAPrintShowsThePage()
+        Dim f = NewEditor()
+        ' What Print's dialog leaves on the document, which the preview would go on printing with.
+        Ui(Sub() f.PrintDocument1.PrintController = New PrintControllerWithStatusDialog(New Drawing.Printing.StandardPrintController))
+        Dim pages As Integer = -1
+        OnDialog(Of PrintPreviewDialog)(Sub(d)
+                                            ' Painting the preview runs the job; Mono keeps its pages in page_infos.
+                                            d.PrintPreviewControl.Refresh()
+                                            pages = CType(GetField(d.PrintPreviewControl, "page_infos"), Array).Length
+                                            d.Close()
+                                        End Sub)
+        Exec(1031)
+        Assert.Equal(1, pages)
     End Sub
 
     <Fact>

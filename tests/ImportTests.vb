@@ -3,7 +3,8 @@ Imports System.Net
 
 ''' <summary>
 ''' Import image (1026) and Import webcam images (1027, FormWebcam), both through image2mode7 run
-''' from the program's folder; a python3 web server on 127.0.0.1 stands in for the camera.
+''' from the program's folder; a python3 web server on 127.0.0.1 stands in for the camera. Also
+''' the T42 import's file chooser (1021).
 ''' </summary>
 Public Class ImportTests
     Implements IDisposable
@@ -88,6 +89,15 @@ Public Class ImportTests
         Exec(1027)
         Assert.Equal("Error", caption)
         Assert.Equal(1, Ui(Function() editor.getPPCount()))
+    End Sub
+
+    <Fact>
+    Public Sub CancellingTheT42ChooserLeavesTheEditorAsItWas()
+        Dim editor = NewEditor()
+        CallPrivate(editor, "Form1_KeyPress", editor, New KeyPressEventArgs("A"c))
+        OnForm(Function(f) f.Text = "Open Teletext Stream File(s)", Sub(f) f.Close())
+        Exec(1021)
+        Assert.StartsWith("A", Ui(Function() editor.getPP(0)).row(1))
     End Sub
 
 End Class

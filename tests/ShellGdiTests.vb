@@ -83,6 +83,8 @@ Public Class ShellGdiTests
             If strokes > 0 AndAlso (runs.Count = 0 OrElse runs.Last() <> strokes) Then runs.Add(strokes)
         Next
         Assert.Equal({3, 2, 3}, runs)
+        ' The text is an edit of its own: the page is marked changed.
+        Assert.True(CBool(GetField(ed, "m_DataDirty")))
     End Sub
 
     <Fact>
