@@ -201,10 +201,23 @@ Public Class EditorTests
     End Sub
 
     <Fact>
-    Public Sub PrintPreviewAfterAPrintShowsThePage()
+    Public Sub PrintAndPrintPreviewFollowEachOther()
         Dim f = NewEditor()
-        ' What Print's dialog leaves on the document, which the preview would go on printing with.
-        Ui(Sub() f.PrintDocument1.PrintController = New PrintControllerWithStatusDialog(New Drawing.Printing.StandardPrintController))
+        Type(f, "Printed")
+        ' The stand-in printer, cups-pdf as the default queue, writes each job into ~/PDF.
+        Dim folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Dim printed = Function() If(Directory.Exists(folder), Directory.GetFiles(folder, "*.pdf").Length, 0)
+        Dim print = Sub()
+                        Dim before = printed()
+                        OnForm(Function(d) d.Text = "Print", Sub(d) CType(d.AcceptButton, Button).PerformClick())
+                        Exec(57607)
+                        For i = 1 To 200
+                            If printed() > before Then Exit For
+                            Threading.Thread.Sleep(100)
+                        Next
+                        Assert.Equal(before + 1, printed())
+                    End Sub
+        print()
         Dim pages As Integer = -1
         OnDialog(Of PrintPreviewDialog)(Sub(d)
                                             ' Painting the preview runs the job; Mono keeps its pages in page_infos.
@@ -214,6 +227,7 @@ Public Class EditorTests
                                         End Sub)
         Exec(1031)
         Assert.Equal(1, pages)
+        print()
     End Sub
 
     <Fact>
