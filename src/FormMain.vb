@@ -1800,18 +1800,11 @@ Partial Public Class FormMain
             Select Case MessageBox.Show("The data has been modified. Do you want to save the changes?", "Save Changes?", MessageBoxButtons.YesNoCancel)
                 Case Windows.Forms.DialogResult.Yes
                     ' Save the data and return true; a page never saved asks for a name as Save
-                    ' does, and cancelling that stops the caller.
-                    Dim saveName As String = m_FileName
-                    If saveName Is Nothing Then
-                        SaveFileDialog1.FileName = OpenFileDialog1.FileName
-                        SaveFileDialog1.Filter = "TTI Files (*)|*.tti"
-                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Return False
-                        saveName = SaveFileDialog1.FileName
-                    End If
-                    SaveData(saveName)
+                    ' does.
+                    If m_FileName Is Nothing Then SaveDataAs() Else SaveData(m_FileName)
 
-                    ' If the save did not succeed, m_DataDirty is still True and the caller is
-                    ' stopped.
+                    ' If the name was cancelled or the save did not succeed, m_DataDirty is still
+                    ' True and the caller is stopped.
                     Return Not m_DataDirty
                 Case Windows.Forms.DialogResult.No
                     ' Discard the data and return true.
@@ -1892,6 +1885,22 @@ Partial Public Class FormMain
         Catch ex As Exception
             MessageBox.Show("Error saving file " & file_name & vbCrLf & ex.Message, "Save Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Save As: asks for a name, suggesting the last opened one, saves there and makes its folder
+    ''' the one both file dialogs start in. Cancel saves nothing.
+    ''' </summary>
+    Private Sub SaveDataAs()
+
+        SaveFileDialog1.FileName = OpenFileDialog1.FileName
+        SaveFileDialog1.Filter = "TTI Files (*)|*.tti"
+        If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+            SaveData(SaveFileDialog1.FileName)
+            OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(SaveFileDialog1.FileName)
+            SaveFileDialog1.InitialDirectory = Path.GetDirectoryName(SaveFileDialog1.FileName)
+        End If
 
     End Sub
 
@@ -3804,26 +3813,14 @@ Partial Public Class FormMain
 
                 ' Without a file name Save works like Save As, suggesting the last opened name.
                 If m_FileName Is Nothing Then
-                    SaveFileDialog1.FileName = OpenFileDialog1.FileName
-                    SaveFileDialog1.Filter = "TTI Files (*)|*.tti"
-                    If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-                        SaveData(SaveFileDialog1.FileName)
-                        OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(SaveFileDialog1.FileName)
-                        SaveFileDialog1.InitialDirectory = Path.GetDirectoryName(SaveFileDialog1.FileName)
-                    End If
+                    SaveDataAs()
                     Exit Sub
                 End If
                 SaveData(m_FileName)
 
             Case 57604
 
-                SaveFileDialog1.FileName = OpenFileDialog1.FileName
-                SaveFileDialog1.Filter = "TTI Files (*)|*.tti"
-                If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-                    SaveData(SaveFileDialog1.FileName)
-                    OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(SaveFileDialog1.FileName)
-                    SaveFileDialog1.InitialDirectory = Path.GetDirectoryName(SaveFileDialog1.FileName)
-                End If
+                SaveDataAs()
 
             Case 57607
 

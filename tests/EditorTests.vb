@@ -111,19 +111,9 @@ Public Class EditorTests
         Dim f = NewEditor()
         Type(f, "A")
         Dim file = Path.Combine(Path.GetTempPath(), "yes-" & Guid.NewGuid().ToString("N") & ".tti")
-        ' Mono's save dialog keeps its name box and Save button in private fields of FileDialog.
-        Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f.SaveFileDialog1)
         For Each name In {Nothing, file}
             OnForm(Function(m) m.Text = "Save Changes?", Sub(m) m.DialogResult = DialogResult.Yes)
-            OnForm(Function(d) d.GetType().Name = "DialogForm",
-                   Sub(d)
-                       If name Is Nothing Then
-                           d.Close()
-                       Else
-                           CType(field("fileNameComboBox"), ComboBox).Text = name
-                           CType(field("openSaveButton"), Button).PerformClick()
-                       End If
-                   End Sub)
+            OnSaveDialog(f, name)
             ' A cancelled name stops the caller; a given one saves there first.
             Assert.Equal(name IsNot Nothing, CBool(CallPrivate(f, "DataSafe")))
         Next

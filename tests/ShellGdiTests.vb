@@ -117,14 +117,7 @@ Public Class ShellGdiTests
     Sub ImageExportToGifWritesTwoBlinkFrames()
         Dim ed = NewEditor()
         Dim file = Path.Combine(Path.GetTempPath(), "shellgdi-" & Guid.NewGuid().ToString("N") & ".gif")
-        ' Mono's save dialog keeps its name box and Save button in private fields of FileDialog.
-        Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(ed.SaveFileDialog1)
-        ' Its form is a private DialogForm.
-        OnForm(Function(f) f.GetType().Name = "DialogForm",
-               Sub(f)
-                   CType(field("fileNameComboBox"), ComboBox).Text = file
-                   CType(field("openSaveButton"), Button).PerformClick()
-               End Sub)
+        OnSaveDialog(ed, file)
         Exec(1029)
         ' 999 ms and 333 ms become 100 and 33 hundredths (CUInt rounds 99.9 up).
         Using gif = Image.FromFile(file)

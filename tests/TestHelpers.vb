@@ -124,6 +124,24 @@ Module TestHelpers
     End Sub
 
     ''' <summary>
+    ''' Answers the next save dialog of the editor's SaveFileDialog1: the name is typed in and
+    ''' saved, or with Nothing the dialog is closed. Mono's dialog form is a private DialogForm, and
+    ''' FileDialog keeps its name box and Save button in private fields.
+    ''' </summary>
+    Sub OnSaveDialog(ed As FormMain, name As String)
+        Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(ed.SaveFileDialog1)
+        OnForm(Function(d) d.GetType().Name = "DialogForm",
+               Sub(d)
+                   If name Is Nothing Then
+                       d.Close()
+                   Else
+                       CType(field("fileNameComboBox"), ComboBox).Text = name
+                       CType(field("openSaveButton"), Button).PerformClick()
+                   End If
+               End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A port of 127.0.0.1 that nothing listens on at the moment.
     ''' </summary>
     Function FreePort() As Integer
