@@ -46,14 +46,15 @@ Public Class FormFastext
                 Mid(Line, 41 - Len(labels(2)), Len(labels(2))) = labels(2)
                 Dim l2 As Integer = 41 - Len(labels(0)) - Len(labels(2))
                 ' With prefixed lengths 6, 5 and 6, the first label fills 1–6 and the last fills
-                ' 35–40. Then l2 = 29, and the middle label starts at CInt(6 + 14.5 - 2.5) = 18.
-                Mid(Line, CInt(Len(labels(0)) + l2 / 2 - Len(labels(1)) / 2), Len(labels(1))) = labels(1)
+                ' 35–40. Then l2 = 29, and the middle label starts at CInt(6 + 14.5 - 2.5) = 18. A
+                ' middle label too long for the gap starts at 1 at the earliest.
+                Mid(Line, Math.Max(1, CInt(Len(labels(0)) + l2 / 2 - Len(labels(1)) / 2)), Len(labels(1))) = labels(1)
             Case 4
                 Mid(Line, 1, Len(labels(0))) = labels(0)
                 Mid(Line, 41 - Len(labels(3)), Len(labels(3))) = labels(3)
                 Dim l2 As Integer = 41 - Len(labels(0)) - Len(labels(3))
-                Mid(Line, CInt(Len(labels(0)) + l2 / 3 - Len(labels(1)) / 2), Len(labels(1))) = labels(1)
-                Mid(Line, CInt(41 - Len(labels(3)) - l2 / 3 - Len(labels(2)) / 2), Len(labels(2))) = labels(2)
+                Mid(Line, Math.Max(1, CInt(Len(labels(0)) + l2 / 3 - Len(labels(1)) / 2)), Len(labels(1))) = labels(1)
+                Mid(Line, Math.Max(1, CInt(41 - Len(labels(3)) - l2 / 3 - Len(labels(2)) / 2)), Len(labels(2))) = labels(2)
         End Select
 
         FormMain.fastextDialogReturns.line = Line

@@ -532,7 +532,7 @@ Partial Public Class FormMain
         interpretDictionary.Add("%t:tt:.tt", " " & String.Format("{0:H:mm:ss}", DateTime.Now))
         interpretDictionary.Add("%t:tt", " " & String.Format("{0:H:mm}", DateTime.Now))
 
-        interpretDictionary.Add("%tt.tt.tt", " " & String.Format("{0:H:mm:ss}", DateTime.Now))
+        interpretDictionary.Add("%tt.tt.tt", " " & String.Format("{0:HH.mm.ss}", DateTime.Now))
         interpretDictionary.Add("%tt.tt", " " & String.Format("{0:HH.mm}", DateTime.Now))
         interpretDictionary.Add("%t.tt.tt", " " & String.Format("{0:H.mm.ss}", DateTime.Now))
         interpretDictionary.Add("%t.tt", " " & String.Format("{0:H.mm}", DateTime.Now))
@@ -633,7 +633,7 @@ Partial Public Class FormMain
         If (e.KeyCode And 65535) = Keys.End AndAlso
             e.Modifiers = Keys.Control Then
             cursorX = 39
-            cursorY = 23
+            cursorY = 24
             e.Handled = True
         End If
 
@@ -786,7 +786,7 @@ Partial Public Class FormMain
             ' Change case
             For rowCount As Integer = textStartSelectionY To textEndSelectionY
                 For colCount As Integer = textStartSelectionX + 1 To textEndSelectionX + 1
-                    If Not charProps(colCount, rowCount).isGraphics Then
+                    If Not charProps(colCount - 1, rowCount).isGraphics Then
                         Select Case param
                             Case 0
                                 Mid(row(rowCount), colCount, 1) = UCase(Mid(row(rowCount), colCount, 1))
@@ -861,7 +861,7 @@ Partial Public Class FormMain
     ''' <summary>
     ''' Normalises the cursor after any move and positions the cursor box PictureBox2 over its cell.
     ''' Column -1 goes to 39 of the row above and 40 or beyond (Tab moves 5) to column 0 of the row
-    ''' below, while row -1 becomes 23 and row 24 becomes 1.
+    ''' below, while row -1 becomes 24 and row 25 becomes 1.
     ''' </summary>
     Private Sub updateCursorPosition()
 
@@ -878,8 +878,8 @@ Partial Public Class FormMain
             cursorX = 0
         End If
 
-        If cursorY = -1 Then cursorY = 23
-        If cursorY = 24 Then cursorY = 1
+        If cursorY = -1 Then cursorY = 24
+        If cursorY = 25 Then cursorY = 1
 
         ' The blink timer is restarted so the next toggle is a full interval away and the cursor
         ' shows solid right after a move.
@@ -1046,6 +1046,11 @@ Partial Public Class FormMain
 
         Dim parts() As String = input.Split(":")
 
+        If parts.Length < 2 Then
+            MessageBox.Show("Can only import from edit.tf", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
         If (parts(0) = "0") Or (parts(0) = "8") Then charSet = 0
         If (parts(0) = "1") Or (parts(0) = "9") Then charSet = 1
         If (parts(0) = "2") Or (parts(0) = "10") Then charSet = 2
@@ -1055,7 +1060,7 @@ Partial Public Class FormMain
         If (parts(0) = "6") Or (parts(0) = "14") Then charSet = 3
         If (parts(0) = "7") Or (parts(0) = "15") Then charSet = 3
 
-        If parts(0) < "8" Then
+        If Val(parts(0)) < 8 Then
             allowBlack = False
         Else
             allowBlack = True
@@ -1398,12 +1403,12 @@ Partial Public Class FormMain
         If e.Button = MouseButtons.Left And Control.ModifierKeys = Keys.Shift Then
 
             ' Cell from the canvas divided into 40 columns and 25 rows, clamped to columns 0–39
-            ' and rows 0–23.
+            ' and rows 0–24.
             snapX = CInt(Fix(e.Location.X / CSng(PictureBox1.Width / 40)))
             snapY = CInt(Fix(e.Location.Y / CSng(PictureBox1.Height / 25)))
 
             snapY = Math.Max(0, snapY)
-            snapY = Math.Min(23, snapY)
+            snapY = Math.Min(24, snapY)
             snapX = Math.Max(0, snapX)
             snapX = Math.Min(39, snapX)
 
@@ -1544,7 +1549,7 @@ Partial Public Class FormMain
                     snapY = CInt(Fix(canvasPoint.Y / CSng(PictureBox1.Height / 25)))
 
                     snapY = Math.Max(0, snapY)
-                    snapY = Math.Min(23, snapY)
+                    snapY = Math.Min(24, snapY)
                     snapX = Math.Max(0, snapX)
                     snapX = Math.Min(39, snapX)
 
@@ -2584,6 +2589,8 @@ Partial Public Class FormMain
         End If
 
         draw2(g, linePen, p, q, r, s, bmp)
+        g.Dispose()
+        linePen.Dispose()
 
         bitmapToTeletext(bmp, row)
         drawPage()
@@ -3092,7 +3099,8 @@ Partial Public Class FormMain
         Next
 
         Dim hBr1 As IntPtr
-        hBr1 = CreatePatternBrush(op.GetHbitmap)
+        Dim hPattern As IntPtr = op.GetHbitmap
+        hBr1 = CreatePatternBrush(hPattern)
         '
         SelectObject(DC2, hBr1)
         'à Mit diesem Call wird unser gewünschter Bereich (pulsiert) gefüllt. Geändert werden müssen lediglich die letzen 3 Parameter.
@@ -3116,6 +3124,9 @@ Partial Public Class FormMain
 
         DeleteDC(DC2) '; Device Context freigeben
         DeleteDC(dc1)
+        DeleteObject(hBr1)
+        DeleteObject(hPattern)
+        op.Dispose()
 
         dc1 = Nothing 'Den Rest an Speicher freischaufeln :)
         DC2 = Nothing
@@ -3148,7 +3159,7 @@ Partial Public Class FormMain
         gifPage1.Add(bmp)
 
         CreateAnimatedGif.AssembleGIF(fileToWrite, gifPage1, gifTiming)
-        bmp.Dispose()
+        gifPage1.ForEach(Sub(frame) frame.Dispose())
 
     End Sub
 
@@ -3173,7 +3184,7 @@ Partial Public Class FormMain
         Next
 
         CreateAnimatedGif.AssembleGIF(fileToWrite, gifPage, gifTiming)
-        bmp.Dispose()
+        gifPage.ForEach(Sub(frame) frame.Dispose())
 
     End Sub
 
@@ -3218,11 +3229,11 @@ Partial Public Class FormMain
                         holdwait.Show()
                         Application.DoEvents()
 
-                        ' Runs an external converter from the current directory on the chosen
+                        ' Runs an external converter from the program's folder on the chosen
                         ' image with -url, reads its whole output, strips line breaks and spaces,
                         ' and imports the result like a dropped link.
                         Dim p As Process = New Process()
-                        Dim pi As ProcessStartInfo = New ProcessStartInfo(System.Environment.CurrentDirectory & "\image2mode7.exe", "-i """ & OpenFileDialog1.FileName & """ -url")
+                        Dim pi As ProcessStartInfo = New ProcessStartInfo(Path.Combine(My.Application.Info.DirectoryPath, "image2mode7.exe"), "-i """ & OpenFileDialog1.FileName & """ -url")
                         pi.UseShellExecute = False
                         pi.RedirectStandardOutput = True
                         pi.CreateNoWindow = True

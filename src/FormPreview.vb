@@ -4,7 +4,8 @@ Imports teletexteditor.TeletextRenderer
 ''' each time Timer1 ticks, redrawing through TeletextRenderer. Load picks the largest font size
 ''' that fits, draws the first subpage, centres it and starts a 333.25 ms blink timer whose
 ''' four-step cycle drives flashing text. PageUp and PageDown change the subpage interval and show
-''' it in Label1 until Timer2 hides it. Escape shows the hidden cursor again and closes the window.
+''' it in Label1 until Timer2 hides it. Escape shows the hidden cursor again, releases the blink
+''' timer and closes the window.
 ''' </summary>
 Public Class FormPreview
 
@@ -39,6 +40,7 @@ Public Class FormPreview
         If e.KeyCode = Keys.Escape Then
             ' The cursor was hidden in Load, so it is shown again before closing.
             System.Windows.Forms.Cursor.Show()
+            blinkTimer.Dispose()
             Me.Close()
         End If
 
@@ -117,6 +119,7 @@ Public Class FormPreview
         interpretCodes = True
         Dim b As Bitmap = renderer.generateBitmap(row, currentFontSize, charSet, False, (blinkStatus > 2), False, False, allowBlack, interpretCodes, interpretDictionary)
         charProps = CType(b.Tag, TeletextRenderer.characterProperties(,))
+        If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
         PictureBox1.Image = b
         PictureBox1.Width = b.Width
         PictureBox1.Height = b.Height

@@ -358,7 +358,7 @@ Public Class FormT42
             Dim total_bytes_read As Long = 0
 
             For i = 0 To OpenFileDialog1.FileNames.Length - 1
-                Using reader As BinaryReader = New BinaryReader(System.IO.File.Open(OpenFileDialog1.FileNames(i), FileMode.Open))
+                Using reader As BinaryReader = New BinaryReader(System.IO.File.Open(OpenFileDialog1.FileNames(i), FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     Dim buffer(41) As Byte
 
                     While (reader.Read(buffer, 0, 42) > 0)
@@ -397,8 +397,8 @@ Public Class FormT42
             Next
 
             ' This raises SelectedIndexChanged, which fills the thumbnails. With no stored pages
-            ' the list is empty and this assignment throws.
-            ListBox1.SelectedIndex = 0
+            ' the list stays empty and nothing is selected.
+            If ListBox1.Items.Count > 0 Then ListBox1.SelectedIndex = 0
 
             ListBox1.PerformLayout()
 

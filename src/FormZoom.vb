@@ -17,6 +17,7 @@ Public Class FormZoom
     ''' (75, 55) to (125, 105).
     ''' </summary>
     Public Sub updateZoom(ByVal picImage As PictureBox, p As Point)
+        If tempBitmap IsNot Nothing Then tempBitmap.Dispose()
         tempBitmap = New Bitmap(zoomWidth, zoomHeight, Imaging.PixelFormat.Format24bppRgb)
         Dim g1 As Graphics = Graphics.FromImage(tempBitmap)
         g1.DrawImage(picImage.Image, New Rectangle(0, 0, zoomWidth, zoomHeight), New Rectangle((p.X - halfWidth), (p.Y - halfHeight), zoomWidth, zoomHeight), GraphicsUnit.Pixel)
@@ -47,7 +48,9 @@ Public Class FormZoom
         ' blurred one.
         e.Graphics.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.NearestNeighbor
         e.Graphics.DrawImage(tempBitmap, 0, 0, 200, 200)
-        e.Graphics.DrawEllipse(New Pen(Color.Gray, 3), 0, 0, Me.Width - 2, Me.Height - 2)
+        Using rimPen As New Pen(Color.Gray, 3)
+            e.Graphics.DrawEllipse(rimPen, 0, 0, Me.Width - 2, Me.Height - 2)
+        End Using
         ' A wide white cross is drawn first and a thin black one over it, so the crosshair stays
         ' visible on light or dark pixels; each arm runs 4 sample pixels, which is 16 screen
         ' pixels, out from the centre at (100, 100).
@@ -58,12 +61,14 @@ Public Class FormZoom
                 e.Graphics.DrawLine(pinkPen, (halfWidth * _ZoomFactor), ((halfHeight + 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
                 e.Graphics.DrawLine(pinkPen, ((halfWidth - 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
                 e.Graphics.DrawLine(pinkPen, ((halfWidth + 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
+                pinkPen.Dispose()
             Else
                 Dim blackPen As New Pen(Color.Black, 1)
                 e.Graphics.DrawLine(blackPen, ((halfWidth * _ZoomFactor)), ((halfHeight - 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
                 e.Graphics.DrawLine(blackPen, ((halfWidth * _ZoomFactor)), ((halfHeight + 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
                 e.Graphics.DrawLine(blackPen, ((halfWidth - 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), ((halfHeight) * _ZoomFactor))
                 e.Graphics.DrawLine(blackPen, ((halfWidth + 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
+                blackPen.Dispose()
             End If
         Next
     End Sub

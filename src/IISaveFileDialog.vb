@@ -512,7 +512,7 @@ Public Class IISaveFileDialog
 
         ' Show blocks until the dialog closes; any result other than S_OK, including the user
         ' cancelling, falls through to the Cancel return.
-        If frm.Show(owner.Handle) = S_OK Then
+        If frm.Show(If(owner Is Nothing, IntPtr.Zero, owner.Handle)) = S_OK Then
             Dim pItem As m_IFileDialog.IShellItem = Nothing
             Dim path As IntPtr = Nothing
 

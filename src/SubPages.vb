@@ -75,6 +75,9 @@ Partial Public Class SubPages
     ''' snapshot, so clearing never raises indexChanged.
     ''' </summary>
     Public Sub clear()
+        For Each page As Control In imagePanel.Controls.Cast(Of Control).ToArray()
+            page.Dispose()
+        Next
         imagePanel.Controls.Clear()
         currentSelectedItems = New ArrayList
             previouscurrentSelectedItems = New ArrayList
@@ -135,6 +138,8 @@ Partial Public Class SubPages
         Else
             imagePanel.Controls.Add(sp)
             imagePanel.Controls.SetChildIndex(sp, afterPosition + 1)
+            ' Selected pages after the new one have moved down, so the list is rebuilt.
+            constructArraySelectedItems(False)
             If focus = True Then clicked(afterPosition + 1, False, False, True)
         End If
             ' Renumbering runs after the child order is final, so labels read 1..n in display
@@ -267,7 +272,7 @@ Partial Public Class SubPages
             If currentSelectedItems.Count = 0 Then
                 clicked(0, False, False, True)
             Else
-                constructArraySelectedItems(True)
+                RaiseEvent indexChanged(currentSelectedItems)
             End If
     End Sub
 

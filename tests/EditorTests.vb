@@ -49,7 +49,12 @@ Public Class EditorTests
         CallPrivate(f, "ProcessCmdKey", New Message(), Keys.Tab)
         Assert.StartsWith("0,2 ", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
         Key(f, Keys.Control Or Keys.End)
-        Assert.StartsWith("39,23", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
+        Assert.StartsWith("39,24", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
+        ' A click on the bottom row puts the cursor there too.
+        Dim bottom = 24 * CInt(GetField(f, "rowHeight")) + 2
+        CallPrivate(f, "Picturebox1_MouseDown", f, New MouseEventArgs(MouseButtons.Left, 1, 2, bottom, 0))
+        CallPrivate(f, "Picturebox1_MouseUp", f, New MouseEventArgs(MouseButtons.Left, 1, 2, bottom, 0))
+        Assert.StartsWith("0,24", Ui(Function() f.CommandBars.StatusBar.FindPane(5).Text))
     End Sub
 
     <Fact>
@@ -94,6 +99,22 @@ Public Class EditorTests
         Assert.Equal("tt-edit*[]", Ui(Function() f.Text))
         Exec(57643)
         Assert.Equal(Space(40), Rows(f)(23))
+        ' A label as long as its box leaves no room to centre it between the others; it then
+        ' starts at the row's first cell.
+        Dim longLabel = New String("L"c, 39)
+        Dim shown = ChrW(2) & longLabel.Substring(20)
+        For Each boxes In {3, 4}
+            OnDialog(Of FormFastext)(Sub(d)
+                                         d.TextBox1.Text = "a"
+                                         d.TextBox2.Text = longLabel
+                                         d.TextBox3.Text = "b"
+                                         If boxes = 4 Then d.TextBox4.Text = "c"
+                                         d.Button1.PerformClick()
+                                     End Sub)
+            Exec(1035)
+            Assert.StartsWith(shown, Rows(f)(23))
+            Assert.Equal(40, Rows(f)(23).Length)
+        Next
     End Sub
 
     <Fact>
@@ -119,6 +140,42 @@ Public Class EditorTests
         Next
         Assert.Contains("OL,1,A" & Space(39), IO.File.ReadAllLines(file))
         IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub SubpageStripKeepsItsSelectionWhenPagesAreInsertedOrDeleted()
+        Ui(Sub()
+               Dim strip As New SubPages With {.multiSelect = True}
+               Dim changes As Integer = 0
+               AddHandler strip.indexChanged, Sub(indexes) changes += 1
+               For i = 1 To 3
+                   strip.insertPage(Nothing, i, False, -1)
+               Next
+               strip.bringFocusTo(2)
+               ' A page put in before the selected one moves it down; a click on another page
+               ' then leaves that page alone selected.
+               strip.insertPage(Nothing, 4, False, 0)
+               strip.clicked(1, False, False, False)
+               Assert.Equal({1}, strip.currentSelectedItems.Cast(Of Integer)())
+               ' Deleting every selected page stops at the last one, which is reported.
+               strip.selectAll()
+               Dim before = changes
+               strip.deleteSelectedPages()
+               Assert.Equal(before + 1, changes)
+               strip.Dispose()
+           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PreviewClosesOnEscapeAndStopsBlinking()
+        NewEditor()
+        Dim blink As Timers.Timer = Nothing
+        OnDialog(Of FormPreview)(Sub(p)
+                                     blink = CType(GetField(p, "blinkTimer"), Timers.Timer)
+                                     CallPrivate(p, "Form1_KeyDown", p, New KeyEventArgs(Keys.Escape))
+                                 End Sub)
+        Exec(1051)
+        Assert.False(blink.Enabled)
     End Sub
 
     <Fact>
@@ -160,6 +217,17 @@ Public Class EditorTests
         Dim alphabet = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_"
         Dim hash = String.Concat(Enumerable.Range(0, 1167).Select(Function(i) alphabet(Convert.ToInt32(bits.Substring(i * 6, 6), 2))))
         CallPrivate(f, "Form1_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "http://edit.tf/#0:" & hash), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        Assert.StartsWith("OK", Rows(f)(2))
+
+        ' Plain words are no link: they are refused and the page stays.
+        Dim caption As String = Nothing
+        OnForm(Function(m) m.Text = "Error", Sub(m)
+                                                 caption = m.Text
+                                                 m.Close()
+                                             End Sub)
+        Ui(Sub() SetField(f, "m_DataDirty", False))
+        CallPrivate(f, "Form1_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "plain words"), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        Assert.Equal("Error", caption)
         Assert.StartsWith("OK", Rows(f)(2))
     End Sub
 

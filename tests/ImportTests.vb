@@ -48,7 +48,14 @@ Public Class ImportTests
                                             dialog.ActiveControl.Text = Path.Combine(folder, "disc.png")
                                             CType(dialog.AcceptButton, Button).PerformClick()
                                         End Sub)
-        Exec(1026)
+        ' Choosing a picture may move the current directory to its folder; the converter still
+        ' runs from the program's folder.
+        Environment.CurrentDirectory = folder
+        Try
+            Exec(1026)
+        Finally
+            Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        End Try
         Dim row() As String = GetField(Editor(), "row")
         Assert.Equal(ChrW(23), row(12)(0))
         Assert.Equal(ChrW(127), row(12)(20))
@@ -98,6 +105,26 @@ Public Class ImportTests
         OnForm(Function(f) f.Text = "Open Teletext Stream File(s)", Sub(f) f.Close())
         Exec(1021)
         Assert.StartsWith("A", Ui(Function() editor.getPP(0)).row(1))
+    End Sub
+
+    <Fact>
+    Public Sub AT42FileWithNoPageThatAnotherProgramHoldsOpenGivesAnEmptyList()
+        NewEditor()
+        Dim t42 = Path.Combine(folder, "empty.t42")
+        Dim pages As Integer = -1
+        Using writer As New FileStream(t42, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
+            OnForm(Function(f) f.Text = "Open Teletext Stream File(s)", Sub(dialog)
+                                                                             dialog.ActiveControl.Text = t42
+                                                                             CType(dialog.AcceptButton, Button).PerformClick()
+                                                                         End Sub)
+            ' The chooser's file name becomes the caption once the files are read.
+            OnForm(Function(f) TypeOf f Is FormT42 AndAlso f.Text = t42, Sub(f)
+                                                                          pages = CType(f, FormT42).ListBox1.Items.Count
+                                                                          f.Close()
+                                                                      End Sub)
+            Exec(1021)
+        End Using
+        Assert.Equal(0, pages)
     End Sub
 
 End Class

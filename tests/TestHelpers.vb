@@ -20,7 +20,7 @@ Module TestHelpers
 
     Private Sub startUi()
         If uiControl IsNot Nothing Then Exit Sub
-        ' The program runs from its own folder, where Import image finds image2mode7.exe.
+        ' The program runs from its own folder, as its start command has it.
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         Dim ready As New ManualResetEvent(False)
         Dim t As New Thread(Sub()
