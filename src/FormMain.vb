@@ -80,13 +80,13 @@ Partial Public Class FormMain
             ' on the bar do nothing.
             PopUp = CommandBars.StatusBar.HitTest(x, y)
             If Not PopUp Is Nothing Then
-                showPopupMenu(1122)
+                showPopupMenu(ID_CONTEXTMENUTELETEXTCODES)
             End If
         End If
     End Sub
 
     Private Sub SubPages_rightClick() Handles subpageList.rightClick
-        showPopupMenu(1124)
+        showPopupMenu(ID_CONTEXTMENUSUBPAGES)
     End Sub
 
     Private Sub showPopupMenu(id As Integer)
@@ -1469,7 +1469,7 @@ Partial Public Class FormMain
 
         ' The right button opens the canvas menu regardless of any left-button handling above.
         If (e.Button = MouseButtons.Right) Then
-            showPopupMenu(1125)
+            showPopupMenu(ID_CONTEXTMENUDRAW)
         End If
 
     End Sub
@@ -3206,14 +3206,14 @@ Partial Public Class FormMain
 
         Select Case e.control.Id
 
-            Case 1021
+            Case ID_FILE_IMPORTPAGESFROMT
 
                 disableTimers()
                 FormT42.ShowDialog()
                 FormT42.Close()
                 enableTimers()
 
-            Case 1026
+            Case ID_FILE_IMPORTIMAGE
 
                 disableTimers()
 
@@ -3260,18 +3260,18 @@ Partial Public Class FormMain
 
                 enableTimers()
 
-            Case 1027
+            Case ID_FILE_IMPORTWEBCAMIMAGES
 
                 disableTimers()
                 FormWebcam.ShowDialog()
                 FormWebcam.Close()
                 enableTimers()
 
-            Case 1028
+            Case ID_FILE_EXPORTTOEDITTF
 
                 encodeEditTF()
 
-            Case 1029
+            Case ID_FILE_EXPORTTOIMAGE
 
                 disableTimers()
                 SaveFileDialog1.Filter = "Bitmap Files (*)|*.bmp;*.gif;*.jpg"
@@ -3298,7 +3298,7 @@ Partial Public Class FormMain
                 End If
                 enableTimers()
 
-            Case 1030
+            Case ID_FILE_EXPORTTOFTP
 
                 ' Refused until the page has a file name and no unsaved changes.
                 If m_FileName Is Nothing Or m_DataDirty = True Then
@@ -3313,7 +3313,7 @@ Partial Public Class FormMain
 
                 enableTimers()
 
-            Case 1031
+            Case ID_FILE_PRINTPREVIEW
 
                 disableTimers()
                 ' Preview and Print each set their own controller, which the other leaves behind.
@@ -3322,11 +3322,11 @@ Partial Public Class FormMain
                 PrintPreviewDialog1.ShowDialog()
                 enableTimers()
 
-            Case 1032
+            Case ID_EDIT_REDO
 
                 doRedo()
 
-            Case 1033
+            Case ID_EDIT_DELETE
 
                 ' Without a selection the character at the cursor is removed and the row padded
                 ' with a space; with one, the selected cells are blanked.
@@ -3344,11 +3344,11 @@ Partial Public Class FormMain
                 updateCursorPosition()
                 drawPage()
 
-            Case 1034
+            Case ID_EDIT_SELECTALL
 
                 doSelectAll()
 
-            Case 1035
+            Case ID_EDIT_FASTEXTFLOF
 
                 disableTimers()
 
@@ -3364,7 +3364,7 @@ Partial Public Class FormMain
                     updateUndoBufferAfterOperation()
                 End If
 
-            Case 1041
+            Case ID_EDIT_REMOVECONTROLCODES
 
                 ' Replaces every control code in the selection with a space; without a selection
                 ' it does nothing.
@@ -3379,91 +3379,91 @@ Partial Public Class FormMain
                 updateUndoBufferAfterOperation()
                 drawPage()
 
-            Case 1043
+            Case ID_SUBPAGES_INSERT
 
                 SubPagesInsert(Nothing, Nothing)
 
-            Case 1044
+            Case ID_SUBPAGES_DELETE
 
                 SubPagesDelete(Nothing, Nothing)
 
-            Case 1045
+            Case ID_VIEW_HIDDENTEXT
 
                 showHiddenInfo = Not showHiddenInfo
                 drawPage()
 
-            Case 1046
+            Case ID_VIEW_BOXEDTEXT
 
                 showBox = Not showBox
                 drawPage()
 
-            Case 1047
+            Case ID_VIEW_CONTROLCODES
 
                 showControlCodes = Not showControlCodes
                 drawPage()
 
-            Case 1048
+            Case ID_VIEW_SCANLINES
 
                 showScanlines = Not showScanlines
                 ' Scanlines only change the overlay's visibility.
                 PictureBox3.Visible = showScanlines
                 drawPage()
 
-            Case 1049
+            Case ID_VIEW_ALLOWBLACKFLOF
 
                 allowBlack = Not allowBlack
                 drawPage()
 
-            Case 1050
+            Case ID_VIEW_GRIDLINES
 
                 showGrid = Not showGrid
                 drawPage()
 
-            Case 1051
+            Case ID_VIEW_PREVIEW
 
                 disableTimers()
                 FormPreview.ShowDialog()
                 FormPreview.Close()
                 enableTimers()
 
-            Case 1053
+            Case ID_HELP_ABOUT
 
                 disableTimers()
                 AboutBox1.ShowDialog()
                 AboutBox1.Close()
                 enableTimers()
 
-            Case 1054
+            Case ID_HELP_VIEWHELP
 
                 Help.ShowHelp(ParentForm, Application.StartupPath & "\tt-edit.chm", HelpNavigator.TableOfContents, "")
 
-            Case 1055
+            Case ID_SUBPAGES_PROPERTIES
 
                 SubPagesProperties(Nothing, Nothing)
 
-            Case 1056
+            Case ID_SUBPAGES_PREVIOUS
 
-                ' Moves to the previous subpage when there is one; Case 1057 likewise moves to the
-                ' next.
+                ' Moves to the previous subpage when there is one; ID_SUBPAGES_NEXT likewise moves
+                ' to the next.
                 If CInt(subpageList.currentSelectedItems(0)) - 1 >= 0 Then
                     subpageList.bringFocusTo(CInt(subpageList.currentSelectedItems(0)) - 1)
                 End If
 
-            Case 1057
+            Case ID_SUBPAGES_NEXT
 
                 If CInt(subpageList.currentSelectedItems(0)) + 1 < subpageList.count() Then
                     subpageList.bringFocusTo(CInt(subpageList.currentSelectedItems(0)) + 1)
                 End If
 
-            Case 1058
+            Case ID_SUBPAGES_MOVEUP
 
                 SubPagesMoveUp()
 
-            Case 1059
+            Case ID_SUBPAGES_MOVEDOWN
 
                 SubPagesMoveDown()
 
-            Case 1060
+            Case ID_ROW_INSERT
 
                 ' Inserts a blank row at the cursor: rows below move down one and row 24 is lost.
                 For j As Integer = 24 To cursorY + 1 Step -1
@@ -3474,7 +3474,7 @@ Partial Public Class FormMain
                 drawPage()
                 updateUndoBufferAfterOperation()
 
-            Case 1061
+            Case ID_ROW_DELETE
 
                 ' Deletes the cursor row: rows below move up one and row 24 becomes blank.
                 For j As Integer = cursorY To 23
@@ -3485,13 +3485,13 @@ Partial Public Class FormMain
                 drawPage()
                 updateUndoBufferAfterOperation()
 
-            Case 1062
+            Case ID_ROW_CLEAR
 
                 row(cursorY) = Space(40)
                 drawPage()
                 updateUndoBufferAfterOperation()
 
-            Case 1063
+            Case ID_CLEARFROMCURSOR
 
                 Dim i As Integer
                 ' Blanks from the cursor column to the end of the row.
@@ -3501,7 +3501,7 @@ Partial Public Class FormMain
                 drawPage()
                 updateUndoBufferAfterOperation()
 
-            Case 1064
+            Case ID_INSERTTEXT_CURRENTSUBPAGE
 
                 ' Writes the subpage counter at the cursor, clipped at column 40. Example: the
                 ' third of five subpages writes "(3/5)".
@@ -3514,217 +3514,217 @@ Partial Public Class FormMain
                 drawPage()
                 updateUndoBufferAfterOperation()
 
-            Case 1065
+            Case ID_CHANGECASE_UPPERCASE
 
                 changeCase(0)
 
-            Case 1066
+            Case ID_CHANGECASE_LOWERCASE
 
                 changeCase(1)
 
-            Case 1067
+            Case ID_CHANGECASE_PROPERCASE
 
                 changeCase(2)
 
-            Case 1068
+            Case ID_ALIGNTEXT_ALIGNLEFT
 
                 alignText(0)
 
-            Case 1069
+            Case ID_ALIGNTEXT_CENTER
 
                 alignText(1)
 
-            Case 1070
+            Case ID_ALIGNTEXT_ALIGNRIGHT
 
                 alignText(2)
 
-            Case 1071
+            Case ID_MOSAICS_MOVELEFT
 
                 moveMosaics(0)
 
-            Case 1072
+            Case ID_MOSAICS_MOVEUP
 
                 moveMosaics(1)
 
-            Case 1073
+            Case ID_MOSAICS_MOVERIGHT
 
                 moveMosaics(2)
 
-            Case 1074
+            Case ID_MOSAICS_MOVEDOWN
 
                 moveMosaics(3)
 
-            Case 1075
+            Case ID_MOSAICS_INVERT
 
                 moveMosaics(4)
 
-            Case 1076
+            Case ID_TT_ALPHABLACK
 
                 ' Each of these commands writes a fixed control code through
                 ' setValueAtCursorLocation, so it also honours the selection and insert mode.
                 setValueAtCursorLocation(0)
 
-            Case 1077
+            Case ID_TT_ALPHARED
 
                 setValueAtCursorLocation(1)
 
-            Case 1078
+            Case ID_TT_ALPHAGREEN
 
                 setValueAtCursorLocation(2)
 
-            Case 1079
+            Case ID_TT_ALPHAYELLOW
 
                 setValueAtCursorLocation(3)
 
-            Case 1080
+            Case ID_TT_ALPHABLUE
 
                 setValueAtCursorLocation(4)
 
-            Case 1081
+            Case ID_TT_ALPHAMAGENTA
 
                 setValueAtCursorLocation(5)
 
-            Case 1082
+            Case ID_TT_ALPHACYAN
 
                 setValueAtCursorLocation(6)
 
-            Case 1083
+            Case ID_TT_ALPHAWHITE
 
                 setValueAtCursorLocation(7)
 
-            Case 1084
+            Case ID_TT_MOSAICSBLACK
 
                 setValueAtCursorLocation(16)
 
-            Case 1085
+            Case ID_TT_MOSAICSRED
 
                 setValueAtCursorLocation(17)
 
-            Case 1086
+            Case ID_TT_MOSAICSGREEN
 
                 setValueAtCursorLocation(18)
 
-            Case 1087
+            Case ID_TT_MOSAICSYELLOW
 
                 setValueAtCursorLocation(19)
 
-            Case 1088
+            Case ID_TT_MOSAICSBLUE
 
                 setValueAtCursorLocation(20)
 
-            Case 1090
+            Case ID_TT_MOSAICSMAGENTA
 
                 setValueAtCursorLocation(21)
 
-            Case 1091
+            Case ID_TT_MOSAICSCYAN
 
                 setValueAtCursorLocation(22)
 
-            Case 1092
+            Case ID_TT_MOSAICSWHITE
 
                 setValueAtCursorLocation(23)
 
-            Case 1093
+            Case ID_TT_FLASH
 
                 setValueAtCursorLocation(8)
 
-            Case 1094
+            Case ID_TT_STEADY
 
                 setValueAtCursorLocation(9)
 
-            Case 1095
+            Case ID_TT_STARTBOX
 
                 setValueAtCursorLocation(11)
 
-            Case 1096
+            Case ID_TT_ENDBOX
 
                 setValueAtCursorLocation(10)
 
-            Case 1099
+            Case ID_TT_NORMALSIZE
 
                 setValueAtCursorLocation(12)
 
-            Case 1100
+            Case ID_TT_DOUBLEHEIGHT
 
                 setValueAtCursorLocation(13)
 
-            Case 1101
+            Case ID_TT_CONCEAL
 
                 setValueAtCursorLocation(24)
 
-            Case 1102
+            Case ID_TT_CONTIGUOUSMOSAICGRAPHICS
 
                 setValueAtCursorLocation(25)
 
-            Case 1103
+            Case ID_TT_SEPARATEDMOSAICGRAPHICS
 
                 setValueAtCursorLocation(26)
 
-            Case 1104
+            Case ID_TT_BLACKBACKGROUND
 
                 setValueAtCursorLocation(28)
 
-            Case 1105
+            Case ID_TT_NEWBACKGROUND
 
                 setValueAtCursorLocation(29)
 
-            Case 1106
+            Case ID_TT_HOLDMOSAICS
 
                 setValueAtCursorLocation(30)
 
-            Case 1107
+            Case ID_TT_RELEASEMOSAICS
 
                 setValueAtCursorLocation(31)
 
-            Case 1108
+            Case ID_DRAW_PIXEL
 
                 drawPixels()
 
-            Case 1109
+            Case ID_DRAW_LINE
 
                 drawLine()
 
-            Case 1110
+            Case ID_DRAW_RECTANGLE
 
                 drawRectangle()
 
-            Case 1111
+            Case ID_DRAW_CIRCLE
 
                 drawCircle()
 
-            Case 1112
+            Case ID_DRAW_FILLAREA
 
                 drawFill()
 
-            Case 1115
+            Case ID_DRAW_PIXELMORE
 
                 drawpixelsmore()
 
-            Case 1116
+            Case ID_DRAW_LINEMORE
 
                 drawLinemore()
 
-            Case 1117
+            Case ID_DRAW_RECTANGLEMORE
 
                 drawRectanglemore()
 
-            Case 1118
+            Case ID_DRAW_CIRCLEMORE
 
                 drawCirclemore()
 
-            Case 1119
+            Case ID_DRAW_TEXTMORE
 
                 drawText()
 
-            Case 1120
+            Case ID_DRAW_FILLAREAMORE
 
                 drawFillmore()
 
-            Case 1132
+            Case ID_FILE_EXIT
 
                 Me.Close()
 
-            Case 1135
+            Case ID_FILES_EXPORTTOANIMATEDGIF
 
                 disableTimers()
                 ' A save dialog with an extra edit box for the delay between frames, defaulting to
@@ -3750,14 +3750,14 @@ Partial Public Class FormMain
                 SaveANIGIFDialog1.Dispose()
                 enableTimers()
 
-            Case 35003
+            Case XTP_ID_FILE_MRU
 
                 If DataSafe() = True Then
                     ' The recent-file entry carries the path in its Parameter.
                     loadData(e.control.Parameter)
                 End If
 
-            Case 57600
+            Case ID_FILE_NEW
 
                 If DataSafe() = False Then
 
@@ -3794,7 +3794,7 @@ Partial Public Class FormMain
 
                 End If
 
-            Case 57601
+            Case ID_FILE_OPEN
 
                 If DataSafe() = False Then
 
@@ -3820,7 +3820,7 @@ Partial Public Class FormMain
 
                 End If
 
-            Case 57603
+            Case ID_FILE_SAVE
 
                 ' Without a file name Save works like Save As, suggesting the last opened name.
                 If m_FileName Is Nothing Then
@@ -3829,11 +3829,11 @@ Partial Public Class FormMain
                 End If
                 SaveData(m_FileName)
 
-            Case 57604
+            Case ID_FILE_SAVE_AS
 
                 SaveDataAs()
 
-            Case 57607
+            Case ID_FILE_PRINT
 
                 disableTimers()
                 PrintDocument1.PrintController = New System.Drawing.Printing.StandardPrintController
@@ -3841,19 +3841,19 @@ Partial Public Class FormMain
                 If PrintDialog1.ShowDialog() = DialogResult.OK Then PrintDocument1.Print()
                 enableTimers()
 
-            Case 57634
+            Case ID_EDIT_COPY
 
                 doCopy()
 
-            Case 57635
+            Case ID_EDIT_CUT
 
                 doCut()
 
-            Case 57637
+            Case ID_EDIT_PASTE
 
                 doPaste()
 
-            Case 57643
+            Case ID_EDIT_UNDO
 
                 doUndo()
 
@@ -3863,90 +3863,91 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' Called by the command bars to refresh each control: undo and redo follow their flags, view
-    ''' toggles and the active tool show as checked, and 1039–1042 need a selection.
+    ''' toggles and the active tool show as checked, and the change case, align, remove control
+    ''' codes and mosaics commands need a selection.
     ''' </summary>
     Private Sub CommandBars_UpdateEvent(ByVal sender As Object, ByVal e As AxXtremeCommandBars._DCommandBarsEvents_UpdateEvent) Handles CommandBars.UpdateEvent
 
         Select Case e.control.Id
 
 
-            Case 1032
+            Case ID_EDIT_REDO
 
                 e.control.Enabled = (redoEnabled)
 
-            Case 57643
+            Case ID_EDIT_UNDO
 
                 e.control.Enabled = (undoEnabled)
 
-            Case 1049
+            Case ID_VIEW_ALLOWBLACKFLOF
 
                 e.control.Checked = allowBlack
 
-            Case 1046
+            Case ID_VIEW_BOXEDTEXT
 
                 e.control.Checked = showBox
 
-            Case 1047
+            Case ID_VIEW_CONTROLCODES
 
                 e.control.Checked = showControlCodes
 
-            Case 1050
+            Case ID_VIEW_GRIDLINES
 
                 e.control.Checked = showGrid
 
-            Case 1045
+            Case ID_VIEW_HIDDENTEXT
 
                 e.control.Checked = showHiddenInfo
 
-            Case 1048
+            Case ID_VIEW_SCANLINES
 
                 e.control.Checked = showScanlines
 
-            Case 1039, 1040, 1041, 1042
+            Case ID_EDIT_CHANGECASE, ID_EDIT_ALIGNTEXT, ID_EDIT_REMOVECONTROLCODES, ID_EDIT_MOSAICS
 
                 e.control.Enabled = (textStartSelectionX <> -1)
 
-            Case 1108
+            Case ID_DRAW_PIXEL
 
                 e.control.Checked = (drawType = "pixel")
 
-            Case 1115
+            Case ID_DRAW_PIXELMORE
 
                 e.control.Checked = (drawType = "pixelmore")
 
-            Case 1109
+            Case ID_DRAW_LINE
 
                 e.control.Checked = (drawType = "line")
 
-            Case 1116
+            Case ID_DRAW_LINEMORE
 
                 e.control.Checked = (drawType = "linemore")
 
-            Case 1111
+            Case ID_DRAW_CIRCLE
 
                 e.control.Checked = (drawType = "circle")
 
-            Case 1118
+            Case ID_DRAW_CIRCLEMORE
 
                 e.control.Checked = (drawType = "circlemore")
 
-            Case 1110
+            Case ID_DRAW_RECTANGLE
 
                 e.control.Checked = (drawType = "rectangle")
 
-            Case 1117
+            Case ID_DRAW_RECTANGLEMORE
 
                 e.control.Checked = (drawType = "rectanglemore")
 
-            Case 1112
+            Case ID_DRAW_FILLAREA
 
                 e.control.Checked = (drawType = "fill")
 
-            Case 1120
+            Case ID_DRAW_FILLAREAMORE
 
                 e.control.Checked = (drawType = "fillmore")
 
-            Case 1119
+            Case ID_DRAW_TEXTMORE
 
                 e.control.Checked = (drawType = "text")
 
