@@ -187,7 +187,7 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' Toggled by Escape; while set, the next typed key is turned into a control code by
-    ''' Form1_KeyPress and the flag clears.
+    ''' FormMain_KeyPress and the flag clears.
     ''' </summary>
     Private escapePressed As Boolean = False
     Private insertPressed As Boolean = False
@@ -252,7 +252,7 @@ Partial Public Class FormMain
     Private showHeader As Boolean = True
     ''' <summary>
     ''' View options read from the registry when the form is constructed and written back in
-    ''' Form1_Closing; GetSetting returns text that VB converts to Boolean.
+    ''' FormMain_Closing; GetSetting returns text that VB converts to Boolean.
     ''' </summary>
     Private allowBlack As Boolean = GetSetting(APP_NAME, "Settings", "allowBlack", "true")
     Private showHiddenInfo As Boolean = GetSetting(APP_NAME, "Settings", "showHiddenInfo", "false")
@@ -565,9 +565,9 @@ Partial Public Class FormMain
     ''' <summary>
     ''' Turns typed characters into cell codes. Printable 32–127 go in unchanged and 166 becomes
     ''' 127. In escape mode '@' to '_' (64–95) give 0–31 and 'a' to 'z' give 1–26, so 'A' and 'a'
-    ''' both give 1. Escape itself (27) is left to Form1_KeyDown.
+    ''' both give 1. Escape itself (27) is left to FormMain_KeyDown.
     ''' </summary>
-    Private Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub FormMain_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
 
         Dim k As Integer = Asc(e.KeyChar)
 
@@ -604,12 +604,12 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' Arrow keys and Tab would otherwise move the focus or the splitter before any KeyDown is
-    ''' raised, so they are handed to Form1_KeyDown here.
+    ''' raised, so they are handed to FormMain_KeyDown here.
     ''' </summary>
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
         Select Case keyData
             Case Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.Tab
-                Form1_KeyDown(Me, New KeyEventArgs(keyData))
+                FormMain_KeyDown(Me, New KeyEventArgs(keyData))
                 Return True
         End Select
         Return MyBase.ProcessCmdKey(msg, keyData)
@@ -619,7 +619,7 @@ Partial Public Class FormMain
     ''' Moves the cursor or toggles modes for navigation keys; arrow keys only change the counters,
     ''' and updateCursorPosition at the end wraps them.
     ''' </summary>
-    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FormMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         If (e.KeyCode And 65535) = Keys.Home AndAlso
             e.Modifiers = Keys.Control Then
@@ -998,7 +998,7 @@ Partial Public Class FormMain
     ''' .tti or .ttix is loaded and the rest ignored. Each path asks DataSafe first so unsaved work
     ''' can be kept.
     ''' </summary>
-    Private Sub Form1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+    Private Sub FormMain_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
 
         Dim droppedText As String = CStr(e.Data.GetData(DataFormats.Text))
 
@@ -1077,7 +1077,7 @@ Partial Public Class FormMain
     ''' Accepts dragged files and text with a copy effect; anything else leaves the effect at none,
     ''' so the drop is refused.
     ''' </summary>
-    Private Sub Form1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+    Private Sub FormMain_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
 
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.Copy
@@ -2113,7 +2113,7 @@ Partial Public Class FormMain
     ''' Cancels closing when DataSafe returns False; otherwise saves window placement, view options
     ''' and command bar layout under APP_NAME.
     ''' </summary>
-    Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub FormMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         If DataSafe() = False Then
 

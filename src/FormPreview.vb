@@ -34,7 +34,7 @@ Public Class FormPreview
     Dim currentSubpage As Integer
 
 
-    Private Sub Form1_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub FormPreview_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
 
 
         If e.KeyCode = Keys.Escape Then
@@ -64,7 +64,7 @@ Public Class FormPreview
         End If
     End Sub
 
-    Private Sub Form7_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FormPreview_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.None
         Me.WindowState = FormWindowState.Maximized
 

@@ -49,7 +49,7 @@ Public Class FormT42
     Private lockRow(0 To 24) As Boolean
     Dim holdUpdate As Boolean = False
     ''' <summary>
-    ''' This is an index into teletextRenderer.fontSizes, chosen in Form2_Load so that 40 columns
+    ''' This is an index into teletextRenderer.fontSizes, chosen in FormT42_Load so that 40 columns
     ''' fit in about 200 pixels.
     ''' </summary>
     Dim thumnnailFontSize As Integer
@@ -225,7 +225,7 @@ Public Class FormT42
         Return Hex(n).PadLeft(length, "0")
     End Function
 
-    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FormT42_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' This keeps the stored rows' spaces, since every column position matters when the copies
         ' are compared.
@@ -459,7 +459,7 @@ Public Class FormT42
         FormMain.addT42page(pagerows)
     End Sub
 
-    Private Sub Form2_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub FormT42_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' db is opened only once files were chosen.
         If Not IsNothing(db) Then db.Dispose()
     End Sub
@@ -502,7 +502,7 @@ Public Class FormT42
     ''' KeyPreview is set in the designer, so Ctrl+A reaches the form even when a child control has
     ''' focus.
     ''' </summary>
-    Private Sub Form2_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub FormT42_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyCode = Keys.A And e.Control Then
             SubPages.selectAll()
@@ -687,7 +687,7 @@ Public Class FormT42
     ''' This refits the font to the new client size. It waits for formLoaded because DoEvents during
     ''' loading can raise resizes early.
     ''' </summary>
-    Private Sub Form2_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub FormT42_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If formLoaded Then
             calculateCurrentFontSize()
             PictureBox1.Invalidate()

@@ -13,12 +13,12 @@ Public Class EditorTests
 
     Private Shared Sub Type(f As FormMain, text As String)
         For Each c As Char In text
-            CallPrivate(f, "Form1_KeyPress", f, New KeyPressEventArgs(c))
+            CallPrivate(f, "FormMain_KeyPress", f, New KeyPressEventArgs(c))
         Next
     End Sub
 
     Private Shared Sub Key(f As FormMain, k As Keys)
-        CallPrivate(f, "Form1_KeyDown", f, New KeyEventArgs(k))
+        CallPrivate(f, "FormMain_KeyDown", f, New KeyEventArgs(k))
     End Sub
 
     <Fact>
@@ -172,7 +172,7 @@ Public Class EditorTests
         Dim blink As Timers.Timer = Nothing
         OnDialog(Of FormPreview)(Sub(p)
                                      blink = CType(GetField(p, "blinkTimer"), Timers.Timer)
-                                     CallPrivate(p, "Form1_KeyDown", p, New KeyEventArgs(Keys.Escape))
+                                     CallPrivate(p, "FormPreview_KeyDown", p, New KeyEventArgs(Keys.Escape))
                                  End Sub)
         Exec(1051)
         Assert.False(blink.Enabled)
@@ -206,7 +206,7 @@ Public Class EditorTests
         Dim f = NewEditor()
         Dim tti = Path.Combine(Path.GetTempPath(), "drop.tti")
         File.WriteAllText(tti, "PN,10000" & vbCrLf & "PS,8000" & vbCrLf & "OL,1,Dropped page" & vbCrLf)
-        CallPrivate(f, "Form1_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {tti}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        CallPrivate(f, "FormMain_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {tti}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.StartsWith("Dropped page", Rows(f)(1))
         Assert.EndsWith("drop.tti]", Ui(Function() f.Text))
 
@@ -216,7 +216,7 @@ Public Class EditorTests
         Dim bits = String.Concat(cells.Select(Function(c) Convert.ToString(c, 2).PadLeft(7, "0"c))).PadRight(1167 * 6, "0"c)
         Dim alphabet = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_"
         Dim hash = String.Concat(Enumerable.Range(0, 1167).Select(Function(i) alphabet(Convert.ToInt32(bits.Substring(i * 6, 6), 2))))
-        CallPrivate(f, "Form1_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "http://edit.tf/#0:" & hash), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        CallPrivate(f, "FormMain_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "http://edit.tf/#0:" & hash), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.StartsWith("OK", Rows(f)(2))
 
         ' Plain words are no link: they are refused and the page stays.
@@ -226,7 +226,7 @@ Public Class EditorTests
                                                  m.Close()
                                              End Sub)
         Ui(Sub() SetField(f, "m_DataDirty", False))
-        CallPrivate(f, "Form1_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "plain words"), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+        CallPrivate(f, "FormMain_DragDrop", f, New DragEventArgs(New DataObject(DataFormats.Text, "plain words"), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.Equal("Error", caption)
         Assert.StartsWith("OK", Rows(f)(2))
     End Sub

@@ -33,7 +33,7 @@ Public Class FtpHelpTests
         Dim server = StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p {0} -u tt -P pw -w -d """ & root & """", port)
         Try
             Dim f = NewEditor()
-            CallPrivate(f, "Form1_KeyPress", f, New KeyPressEventArgs("A"c))
+            CallPrivate(f, "FormMain_KeyPress", f, New KeyPressEventArgs("A"c))
             Dim saved = Path.Combine(dir, "P100.tti")
             CallPrivate(f, "SaveData", saved)
 

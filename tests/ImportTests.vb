@@ -101,7 +101,7 @@ Public Class ImportTests
     <Fact>
     Public Sub CancellingTheT42ChooserLeavesTheEditorAsItWas()
         Dim editor = NewEditor()
-        CallPrivate(editor, "Form1_KeyPress", editor, New KeyPressEventArgs("A"c))
+        CallPrivate(editor, "FormMain_KeyPress", editor, New KeyPressEventArgs("A"c))
         OnForm(Function(f) f.Text = "Open Teletext Stream File(s)", Sub(f) f.Close())
         Exec(1021)
         Assert.StartsWith("A", Ui(Function() editor.getPP(0)).row(1))
