@@ -94,9 +94,9 @@ Partial Public Class FormMain
         ' Looks up the designer-defined bar with this id and copies each of its controls into a
         ' fresh popup bar, so the popup is rebuilt on every call and the designer bar itself is
         ' never shown.
-        Dim popupId = CommandBars.DesignerControls.Find(, id)
+        Dim designerControl = CommandBars.DesignerControls.Find(, id)
         Dim popup = CommandBars.Add("Popup", XTPBarPosition.xtpBarPopup)
-        For Each cbc As CommandBarControl In popupId.CommandBar.Controls
+        For Each cbc As CommandBarControl In designerControl.CommandBar.Controls
             cbc.Copy(popup)
         Next
         popup.ShowPopup()
@@ -1240,7 +1240,7 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub decodeEditTF(ByVal hashstring As String)
 
-        Dim c As String = "0123456789abcdef"
+        Dim hexDigits As String = "0123456789abcdef"
         Dim q = 0
         Dim n = 0
         Dim i As Integer
@@ -1255,8 +1255,8 @@ Partial Public Class FormMain
                 For q = 39 To 0 Step -1
                     n = 2 * (i * 40 + q)
                     If (n + 1) < hashstring.Length Then
-                        a = c.IndexOf(hashstring.Substring(n, 1))
-                        b = c.IndexOf(hashstring.Substring(n + 1, 1))
+                        a = hexDigits.IndexOf(hashstring.Substring(n, 1))
+                        b = hexDigits.IndexOf(hashstring.Substring(n + 1, 1))
                         If a > -1 And b > -1 Then
                             ' Mod 128 drops the top bit, so "c1" (193) becomes 65.
                             Dim t = (a * 16 + b) Mod 128
@@ -1269,35 +1269,33 @@ Partial Public Class FormMain
 
         If hashstring.Length = 1120 Or hashstring.Length = 1167 Then
 
-            Dim currentX = 0
-            Dim sixteenBits = 0
-            Dim c2 As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_"
-            Dim i2 As Integer
-            Dim a2 As Integer
-            Dim b2 As Integer
+            Dim cellCode = 0
+            Dim base64Digits As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_"
+            Dim digitIndex As Integer
+            Dim digitValue As Integer
+            Dim cellBit As Integer
             Dim currentBit As Integer
 
             ' Walks the string as a stream of 6-bit groups, accumulating 7 bits per cell; when the
             ' bit index modulo 7 reaches 6 the cell is complete and is written.
-            For i2 = 0 To hashstring.Length - 1
-                c = hashstring.Substring(i2, 1)
-                a2 = c2.IndexOf(c)
+            For digitIndex = 0 To hashstring.Length - 1
+                digitValue = base64Digits.IndexOf(hashstring.Substring(digitIndex, 1))
                 For currentBit = 0 To 5
                     ' Example: the second character's first bit is global bit 6, which completes
                     ' cell 0 (row 0, column 0); cell 1 completes at global bit 13, the third
                     ' character's second bit.
-                    b2 = (6 * i2 + currentBit) Mod 7
-                    Dim abc As Integer = a2 And (1 << (5 - currentBit))
-                    If abc > 0 Then abc = 1
-                    sixteenBits = sixteenBits Or (abc << (6 - b2))
-                    If b2 = 6 Then
+                    cellBit = (6 * digitIndex + currentBit) Mod 7
+                    Dim bit As Integer = digitValue And (1 << (5 - currentBit))
+                    If bit > 0 Then bit = 1
+                    cellCode = cellCode Or (bit << (6 - cellBit))
+                    If cellBit = 6 Then
                         ' Cell index from the bit position, then column = index Mod 40 and row =
                         ' index \ 40.
-                        Dim x As Integer = (6 * i2 + currentBit - b2) / 7
+                        Dim x As Integer = (6 * digitIndex + currentBit - cellBit) / 7
                         Dim y As Integer = x Mod 40
                         x = (x - y) / 40
-                        Mid(row(x), y + 1, 1) = Chr(sixteenBits)
-                        sixteenBits = 0
+                        Mid(row(x), y + 1, 1) = Chr(cellCode)
+                        cellCode = 0
                     End If
                 Next
             Next
@@ -2733,24 +2731,24 @@ Partial Public Class FormMain
 
                 If (Not (IsNothing(fontDialogReturns))) Then
 
-                    Dim h2 As IntPtr = g.GetHdc
+                    Dim hdc As IntPtr = g.GetHdc
                     ' Builds a GDI font from the dialog: size as height, weight 700 when bold,
                     ' italic and underline from the check boxes, and the chosen face name; it is
                     ' deleted again once the text is drawn.
-                    Dim q As Long = CreateFont(fontDialogReturns.size, 0, 0, 0,
+                    Dim hFont As Long = CreateFont(fontDialogReturns.size, 0, 0, 0,
                                     IIf(fontDialogReturns.chbBold = True, 700, 0),
                                     CInt(fontDialogReturns.chbItalic),
                                     CInt(fontDialogReturns.chbUnderline),
                                     0, 0, 0, 0, 3, 0, fontDialogReturns.selectedFontFamily)
 
-                    SelectObject(h2, q)
+                    SelectObject(hdc, hFont)
 
-                    SetTextColor(h2, colorWhiteWin32)
-                    SetBkMode(h2, 1)
+                    SetTextColor(hdc, colorWhiteWin32)
+                    SetBkMode(hdc, 1)
 
-                    TextOut(h2, x, y, fontDialogReturns.text, Len(fontDialogReturns.text))
+                    TextOut(hdc, x, y, fontDialogReturns.text, Len(fontDialogReturns.text))
 
-                    DeleteObject(q)
+                    DeleteObject(hFont)
                     ' The device context must be released before the bitmap is used through GDI+
                     ' again, which bitmapToTeletext does next.
                     g.ReleaseHdc()
@@ -3081,7 +3079,7 @@ Partial Public Class FormMain
         BitBlt(DC2, 0, 0, mbmp.Width, mbmp.Height, dc1, 0, 0, &HCC0020) '&HCC0020 = SrcCopy
         GdiFlush()
 
-        Dim op As New Bitmap(8, 8)
+        Dim patternBitmap As New Bitmap(8, 8)
 
         Dim i As Integer
         Dim o As Integer
@@ -3089,17 +3087,17 @@ Partial Public Class FormMain
         i = 0
         ' Each bitsBrush entry is one brush row, with bit 7 as the leftmost pixel. Example: &HAA
         ' sets columns 0, 2, 4 and 6.
-        For Each cel As Integer In patternDialogReturns.bitsBrush
+        For Each brushRow As Integer In patternDialogReturns.bitsBrush
             For o = 0 To 7
-                If isBitSet(cel, 7 - o) Then
-                    op.SetPixel(o, i, Color.White)
+                If isBitSet(brushRow, 7 - o) Then
+                    patternBitmap.SetPixel(o, i, Color.White)
                 End If
             Next
             i = i + 1
         Next
 
         Dim hBr1 As IntPtr
-        Dim hPattern As IntPtr = op.GetHbitmap
+        Dim hPattern As IntPtr = patternBitmap.GetHbitmap
         hBr1 = CreatePatternBrush(hPattern)
         '
         SelectObject(DC2, hBr1)
@@ -3126,7 +3124,7 @@ Partial Public Class FormMain
         DeleteDC(dc1)
         DeleteObject(hBr1)
         DeleteObject(hPattern)
-        op.Dispose()
+        patternBitmap.Dispose()
 
         dc1 = Nothing 'Den Rest an Speicher freischaufeln :)
         DC2 = Nothing

@@ -56,12 +56,12 @@ Public Class FormZoom
         ' pixels, out from the centre at (100, 100).
         For i = 0 To 1
             If i = 0 Then
-                Dim pinkPen As New Pen(Color.White, 3)
-                e.Graphics.DrawLine(pinkPen, (halfWidth * _ZoomFactor), ((halfHeight - 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
-                e.Graphics.DrawLine(pinkPen, (halfWidth * _ZoomFactor), ((halfHeight + 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
-                e.Graphics.DrawLine(pinkPen, ((halfWidth - 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
-                e.Graphics.DrawLine(pinkPen, ((halfWidth + 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
-                pinkPen.Dispose()
+                Dim whitePen As New Pen(Color.White, 3)
+                e.Graphics.DrawLine(whitePen, (halfWidth * _ZoomFactor), ((halfHeight - 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
+                e.Graphics.DrawLine(whitePen, (halfWidth * _ZoomFactor), ((halfHeight + 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
+                e.Graphics.DrawLine(whitePen, ((halfWidth - 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
+                e.Graphics.DrawLine(whitePen, ((halfWidth + 4) * _ZoomFactor), (halfHeight * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
+                whitePen.Dispose()
             Else
                 Dim blackPen As New Pen(Color.Black, 1)
                 e.Graphics.DrawLine(blackPen, ((halfWidth * _ZoomFactor)), ((halfHeight - 4) * _ZoomFactor), (halfWidth * _ZoomFactor), (halfHeight * _ZoomFactor))
