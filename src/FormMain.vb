@@ -51,12 +51,6 @@ Partial Public Class FormMain
         Public biClrImportant As Integer
     End Structure
 
-    Private Structure LOGBRUSH
-        Public lbStyle As Integer
-        Public lbColor As Integer
-        Public lbHatch As Integer
-    End Structure
-
     ''' <summary>
     ''' Created anew for each animated GIF export and disposed afterwards; its OnFileOk handler
     ''' stores the frame delay typed into the dialog's extra edit box at index 0, where the Execute
@@ -312,7 +306,7 @@ Partial Public Class FormMain
     Private colorBlack As Color = System.Drawing.Color.FromArgb(255, 0, 0, 0)
 
     ''' <summary>
-    ''' The same white as a GDI COLORREF, for SetTextColor and LOGBRUSH.
+    ''' The same white as a GDI COLORREF, for SetTextColor.
     ''' </summary>
     Private colorWhiteWin32 As Integer = 16777215
 
@@ -494,13 +488,11 @@ Partial Public Class FormMain
         PictureBox3.Width = bmp.Width
         PictureBox3.Height = bmp.Height
 
-        Dim tempPP As New pageProperties
-
         ' With at least one subpage, the selected one keeps its header fields but receives a copy
         ' of the rows and a freshly rendered thumbnail.
         If subpageList.count() <> 0 Then
 
-            tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
+            Dim tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
             tempPP.row = ArrayCopyRow()
             subpageList.updatePage(renderer.generateBitmap(row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, CInt(subpageList.currentSelectedItems(0)))
 
@@ -621,7 +613,7 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub FormMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
-        If (e.KeyCode And 65535) = Keys.Home AndAlso
+        If e.KeyCode = Keys.Home AndAlso
             e.Modifiers = Keys.Control Then
             cursorX = 0
             cursorY = 1
@@ -630,7 +622,7 @@ Partial Public Class FormMain
             e.Handled = True
         End If
 
-        If (e.KeyCode And 65535) = Keys.End AndAlso
+        If e.KeyCode = Keys.End AndAlso
             e.Modifiers = Keys.Control Then
             cursorX = 39
             cursorY = 24
@@ -1835,8 +1827,7 @@ Partial Public Class FormMain
 
         For lCount As Integer = 0 To subpageList.count() - 1
 
-            Dim tempPP = New pageProperties
-            tempPP = CType(subpageList.getPagePP(lCount), pageProperties)
+            Dim tempPP = CType(subpageList.getPagePP(lCount), pageProperties)
             canvasIndex = canvasIndex + 1
 
             outstr = outstr & "PN," & tempPP.PN & canvasIndex.ToString().PadLeft(2, "0"c) & vbNewLine
@@ -2060,9 +2051,7 @@ Partial Public Class FormMain
 
         If subpageList.count() > 0 Then
 
-            Dim tempPP = New pageProperties
-
-            tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
+            Dim tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
 
             row = tempPP.row
 
@@ -2187,8 +2176,7 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub SubPagesInsert(sender As Object, e As EventArgs)
 
-        Dim tempPP = New pageProperties
-        tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
+        Dim tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
         tempPP.row = ArrayCopyRow()
 
         subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, True, CInt(subpageList.currentSelectedItems(0)))
@@ -2229,9 +2217,7 @@ Partial Public Class FormMain
         enableTimers()
 
         If returnValue = DialogResult.OK Then
-            Dim tempPP = New pageProperties
-            tempPP = propertiesDialogReturns.pp
-            subpageList.updatePage(Nothing, tempPP, CInt(subpageList.currentSelectedItems(0)))
+            subpageList.updatePage(Nothing, propertiesDialogReturns.pp, CInt(subpageList.currentSelectedItems(0)))
             ' Running the handler again also resets cursor, selection and undo history.
             SubPages_indexChanged(subpageList.currentSelectedItems)
             enableTimers()
@@ -2564,9 +2550,6 @@ Partial Public Class FormMain
 
         g.DrawImage(rowBeforeDrawBMP, 0, 0, 80, 72)
 
-        Dim lb As New LOGBRUSH
-        lb.lbColor = colorWhiteWin32
-
         Dim linePen As New Pen(colorWhite)
         linePen.Width = 1
 
@@ -2615,9 +2598,7 @@ Partial Public Class FormMain
 
         For i As Integer = 1 To subpageList.count() - 1
 
-            Dim tempPP = New pageProperties
-
-            tempPP = CType(subpageList.getPagePP(i), pageProperties)
+            Dim tempPP = CType(subpageList.getPagePP(i), pageProperties)
 
             ' Rendered only to obtain that subpage's cell properties for drawPixelBitmap and
             ' bitmapToTeletext.
@@ -3126,15 +3107,6 @@ Partial Public Class FormMain
         DeleteObject(hPattern)
         patternBitmap.Dispose()
 
-        dc1 = Nothing 'Den Rest an Speicher freischaufeln :)
-        DC2 = Nothing
-        hBitmap = Nothing
-        hBitmap2 = Nothing
-        hOldBitmap = Nothing
-        hOldBitmap2 = Nothing
-        pBit = Nothing
-        bi = Nothing
-
     End Sub
 
     ''' <summary>
@@ -3172,8 +3144,7 @@ Partial Public Class FormMain
         Dim bmp As Bitmap = Nothing
         For i As Integer = 0 To subpageList.count - 1
 
-            Dim tempPP = New pageProperties
-            tempPP = CType(subpageList.getPagePP(i), pageProperties)
+            Dim tempPP = CType(subpageList.getPagePP(i), pageProperties)
 
             bmp = renderer.generateBitmap(tempPP.row, 16, charSet, False, True, True, False, allowBlack, False, Nothing)
             gifTiming(i) = time
@@ -3306,7 +3277,7 @@ Partial Public Class FormMain
 
                 disableTimers()
 
-                Dim returnValue As DialogResult = FormFTP.ShowDialog()
+                FormFTP.ShowDialog()
                 FormFTP.Dispose()
 
                 enableTimers()

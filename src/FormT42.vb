@@ -485,7 +485,7 @@ Public Class FormT42
                     Else
                         ' This appends forty spaces so each row has at least 40 characters for the
                         ' renderer. Longer rows are not cut.
-                        rows(i) = rows(i) & Space(40).Substring(0, 40)
+                        rows(i) = rows(i) & Space(40)
                     End If
                 Next
 

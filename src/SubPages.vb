@@ -245,7 +245,7 @@ Partial Public Class SubPages
     Private Sub renumberLabels()
         Dim n As Integer = 1
         For Each controlPanel As Panel In imagePanel.Controls
-            CType(CType(controlPanel.Controls.Item(1), Label), Label).Text = n
+            CType(controlPanel.Controls.Item(1), Label).Text = n
             n = n + 1
         Next
     End Sub
