@@ -37,8 +37,8 @@ Public Class IISaveFileDialog
     ''' Both fields refer to the one dialog object made in the constructor, which every
     ''' ShowDialog call reuses.
     ''' </summary>
-    Private frm As m_IFileDialog.IFileDialog
-    Private cstm As m_IFileDialog.IFileDialogCustomize
+    Private fileDialog As m_IFileDialog.IFileDialog
+    Private customize As m_IFileDialog.IFileDialogCustomize
 #End Region
 
 
@@ -277,11 +277,11 @@ Public Class IISaveFileDialog
         MyBase.New()
         ' The dialog object is made once here, so custom controls can be added before
         ' ShowDialog is called.
-        frm = New m_IFileDialog.FileSaveDialogRCW
+        fileDialog = New m_IFileDialog.FileSaveDialogRCW
 
         ' The customize interface is taken from that same object, so controls added through
-        ' cstm appear in the dialog that frm shows.
-        cstm = frm
+        ' customize appear in the dialog that fileDialog shows.
+        customize = fileDialog
     End Sub
 
 #End Region
@@ -290,63 +290,63 @@ Public Class IISaveFileDialog
 #Region "Functions"
 
     ''' <summary>
-    ''' This and each control method below forward to cstm and return its result unchanged, with
-    ''' S_OK meaning success; dwIDCtl is the ID the caller picks for the control and later uses
-    ''' to reach it.
+    ''' This and each control method below forward to customize and return its result unchanged,
+    ''' with S_OK meaning success; dwIDCtl is the ID the caller picks for the control and later
+    ''' uses to reach it.
     ''' </summary>
     Public Function EnableOpenDropDown(ByVal dwIDCtl As Integer) As UInteger
-        Return cstm.EnableOpenDropDown(dwIDCtl)
+        Return customize.EnableOpenDropDown(dwIDCtl)
     End Function
 
     Public Function AddMenu(ByVal dwIDCtl As Integer, ByVal pszLabel As String) As UInteger
-        Return cstm.AddMenu(dwIDCtl, pszLabel)
+        Return customize.AddMenu(dwIDCtl, pszLabel)
     End Function
 
     Public Function AddPushButton(ByVal dwIDCtl As Integer, ByVal pszLabel As String) As UInteger
-        Return cstm.AddPushButton(dwIDCtl, pszLabel)
+        Return customize.AddPushButton(dwIDCtl, pszLabel)
     End Function
 
     Public Function AddComboBox(ByVal dwIDCtl As Integer) As UInteger
-        Return cstm.AddComboBox(dwIDCtl)
+        Return customize.AddComboBox(dwIDCtl)
     End Function
 
     Public Function AddRadioButtonList(ByVal dwIDCtl As Integer) As UInteger
-        Return cstm.AddRadioButtonList(dwIDCtl)
+        Return customize.AddRadioButtonList(dwIDCtl)
     End Function
 
     Public Function AddCheckButton(ByVal dwIDCtl As Integer, ByVal pszLabel As String, ByVal bChecked As Boolean) As UInteger
-        Return cstm.AddCheckButton(dwIDCtl, pszLabel, bChecked)
+        Return customize.AddCheckButton(dwIDCtl, pszLabel, bChecked)
     End Function
 
     Public Function AddEditBox(ByVal dwIDCtl As Integer, ByVal pszText As String) As UInteger
-        Return cstm.AddEditBox(dwIDCtl, pszText)
+        Return customize.AddEditBox(dwIDCtl, pszText)
     End Function
 
     Public Function AddSeparator(ByVal dwIDCtl As Integer) As UInteger
-        Return cstm.AddSeparator(dwIDCtl)
+        Return customize.AddSeparator(dwIDCtl)
     End Function
 
     Public Function AddText(ByVal dwIDCtl As Integer, ByVal pszText As String) As UInteger
-        Return cstm.AddText(dwIDCtl, pszText)
+        Return customize.AddText(dwIDCtl, pszText)
     End Function
 
     Public Function SetControlLabel(ByVal dwIDCtl As Integer, ByVal pszLabel As String) As UInteger
-        Return cstm.SetControlLabel(dwIDCtl, pszLabel)
+        Return customize.SetControlLabel(dwIDCtl, pszLabel)
     End Function
 
     Public Function GetControlState(ByVal dwIDCtl As Integer, ByRef pdwState As Integer) As UInteger
-        Return cstm.GetControlState(dwIDCtl, pdwState)
+        Return customize.GetControlState(dwIDCtl, pdwState)
     End Function
 
     Public Function SetControlState(ByVal dwIDCtl As Integer, ByVal dwState As Integer) As UInteger
-        Return cstm.SetControlState(dwIDCtl, dwState)
+        Return customize.SetControlState(dwIDCtl, dwState)
     End Function
 
     Public Function GetEditBoxText(ByVal dwIDCtl As Integer) As String
         Dim pszText As IntPtr
         ' The dialog allocates the returned text, so it is copied into a managed string and
         ' then freed; if the call fails, an empty string is returned instead.
-        If cstm.GetEditBoxText(dwIDCtl, pszText) = S_OK Then
+        If customize.GetEditBoxText(dwIDCtl, pszText) = S_OK Then
             GetEditBoxText = Marshal.PtrToStringUni(pszText)
             ' Must come after PtrToStringUni, because the copy reads from this memory.
             Marshal.FreeCoTaskMem(pszText)
@@ -356,63 +356,63 @@ Public Class IISaveFileDialog
     End Function
 
     Public Function SetEditBoxText(ByVal dwIDCtl As Integer, ByVal pszText As String) As UInteger
-        Return cstm.SetEditBoxText(dwIDCtl, pszText)
+        Return customize.SetEditBoxText(dwIDCtl, pszText)
     End Function
 
     Public Function GetCheckButtonState(ByVal dwIDCtl As Integer) As Boolean
         Dim bChecked As Boolean
 
         ' bChecked starts False and is returned as this call leaves it.
-        cstm.GetCheckButtonState(dwIDCtl, bChecked)
+        customize.GetCheckButtonState(dwIDCtl, bChecked)
 
         Return bChecked
     End Function
 
     Public Function SetCheckButtonState(ByVal dwIDCtl As Integer, ByVal bChecked As Boolean) As UInteger
-        Return cstm.SetCheckButtonState(dwIDCtl, bChecked)
+        Return customize.SetCheckButtonState(dwIDCtl, bChecked)
     End Function
 
     Public Function AddControlItem(ByVal dwIDCtl As Integer, ByVal dwIDItem As Integer, ByVal pszLabel As String) As UInteger
-        Return cstm.AddControlItem(dwIDCtl, dwIDItem, pszLabel)
+        Return customize.AddControlItem(dwIDCtl, dwIDItem, pszLabel)
     End Function
 
     Public Function RemoveControlItem(ByVal dwIDCtl As Integer, ByVal dwIDItem As Integer) As UInteger
-        Return cstm.RemoveControlItem(dwIDCtl, dwIDItem)
+        Return customize.RemoveControlItem(dwIDCtl, dwIDItem)
     End Function
 
     Public Function RemoveAllControlItems(ByVal dwIDCtl As Integer) As UInteger
-        Return cstm.RemoveAllControlItems(dwIDCtl)
+        Return customize.RemoveAllControlItems(dwIDCtl)
     End Function
 
     Public Function GetControlItemState(ByVal dwIDCtl As Integer, ByVal dwIDItem As Integer, ByRef pdwState As Integer) As UInteger
-        Return cstm.GetControlItemState(dwIDCtl, dwIDItem, pdwState)
+        Return customize.GetControlItemState(dwIDCtl, dwIDItem, pdwState)
     End Function
 
     Public Function SetControlItemState(ByVal dwIDCtl As Integer, ByVal dwIDItem As Integer, ByVal dwState As Integer) As UInteger
-        Return cstm.SetControlItemState(dwIDCtl, dwIDItem, dwState)
+        Return customize.SetControlItemState(dwIDCtl, dwIDItem, dwState)
     End Function
 
     Public Function GetSelectedControlItem(ByVal dwIDCtl As Integer, ByRef pdwIDItem As Integer) As UInteger
-        Return cstm.GetSelectedControlItem(dwIDCtl, pdwIDItem)
+        Return customize.GetSelectedControlItem(dwIDCtl, pdwIDItem)
     End Function
 
     Public Function SetSelectedControlItem(ByVal dwIDCtl As Integer, ByVal dwIDItem As Integer) As UInteger
-        Return cstm.SetSelectedControlItem(dwIDCtl, dwIDItem)
+        Return customize.SetSelectedControlItem(dwIDCtl, dwIDItem)
     End Function
 
     ''' <summary>
     ''' Controls added after this call and before EndVisualGroup are grouped under pszLabel.
     ''' </summary>
     Public Function StartVisualGroup(ByVal dwIDCtl As Integer, ByVal pszLabel As String) As UInteger
-        Return cstm.StartVisualGroup(dwIDCtl, pszLabel)
+        Return customize.StartVisualGroup(dwIDCtl, pszLabel)
     End Function
 
     Public Function EndVisualGroup() As UInteger
-        Return cstm.EndVisualGroup()
+        Return customize.EndVisualGroup()
     End Function
 
     Public Function MakeProminent(ByVal dwIDCtl As Integer) As UInteger
-        Return cstm.MakeProminent(dwIDCtl)
+        Return customize.MakeProminent(dwIDCtl)
     End Function
 
     Public Overloads Function ShowDialog(ByVal owner As System.Windows.Forms.IWin32Window) As System.Windows.Forms.DialogResult
@@ -423,17 +423,17 @@ Public Class IISaveFileDialog
         Dim options As UInteger
         ' The dialog's current options are read first so the bits below are added to them
         ' rather than replacing them.
-        frm.GetOptions(options)
+        fileDialog.GetOptions(options)
 
-        options = options Or &H8UI Or &H40UI Or &H100UI Or &H10000UI Or &H2000000UI
+        options = options Or m_IFileDialog.FOS.FOS_NOCHANGEDIR Or m_IFileDialog.FOS.FOS_FORCEFILESYSTEM Or m_IFileDialog.FOS.FOS_NOVALIDATE Or m_IFileDialog.FOS.FOS_NOTESTFILECREATE Or m_IFileDialog.FOS.FOS_DONTADDTORECENT
         If OverwritePrompt Then
-            ' The &H2 bit follows OverwritePrompt: it is set when that property is True and
-            ' cleared when it is False, even if the current options already held it.
-            options = options Or &H2UI
+            ' FOS_OVERWRITEPROMPT follows OverwritePrompt: it is set when that property is True
+            ' and cleared when it is False, even if the current options already held it.
+            options = options Or m_IFileDialog.FOS.FOS_OVERWRITEPROMPT
         Else
-            options = options And Not &H2UI
+            options = options And Not m_IFileDialog.FOS.FOS_OVERWRITEPROMPT
         End If
-        frm.SetOptions(options)
+        fileDialog.SetOptions(options)
 
 
         If Not String.IsNullOrEmpty(Filter) Then
@@ -459,21 +459,21 @@ Public Class IISaveFileDialog
                     filters(CInt(i / 2)).pszSpec = tmp(i + 1)
                 Next
 
-                frm.SetFileTypes(CUInt(filters.Length), filters)
+                fileDialog.SetFileTypes(CUInt(filters.Length), filters)
 
                 ' FilterIndex is passed only when it names an existing entry, so with two
                 ' filters only 1 or 2 reach SetFileTypeIndex.
                 If FilterIndex > 0 AndAlso FilterIndex <= filters.Length Then
-                    frm.SetFileTypeIndex(CUInt(FilterIndex))
+                    fileDialog.SetFileTypeIndex(CUInt(FilterIndex))
                 End If
             End If
         End If
 
         If Not (FileName Is Nothing) Then
-            frm.SetFileName(FileName)
+            fileDialog.SetFileName(FileName)
         End If
 
-        If Not String.IsNullOrEmpty(DefaultExt) Then frm.SetDefaultExtension(DefaultExt)
+        If Not String.IsNullOrEmpty(DefaultExt) Then fileDialog.SetDefaultExtension(DefaultExt)
 
         If Not String.IsNullOrEmpty(InitialFolder) Then
             Dim riid As System.Guid
@@ -485,7 +485,7 @@ Public Class IISaveFileDialog
             ' If the path cannot be turned into a shell item, the folder is left unset and the
             ' dialog still opens.
             If SHCreateItemFromParsingName(InitialFolder, IntPtr.Zero, riid, item) = S_OK Then
-                frm.SetFolder(item)
+                fileDialog.SetFolder(item)
             End If
         End If
 
@@ -496,36 +496,36 @@ Public Class IISaveFileDialog
             riid = New System.Guid("43826D1E-E718-42EE-BC55-A1E261C37BFE")
             ' Same conversion as InitialFolder, but the result goes to SetDefaultFolder.
             If SHCreateItemFromParsingName(DefaultFolder, IntPtr.Zero, riid, item) = S_OK Then
-                frm.SetDefaultFolder(item)
+                fileDialog.SetDefaultFolder(item)
             End If
         End If
 
         ' As with FileName, only Nothing skips this; an empty title is still passed.
         If Not (Title Is Nothing) Then
-            frm.SetTitle(Title)
+            fileDialog.SetTitle(Title)
         End If
 
         Dim cookie As UInteger
         ' The event sink is attached before Show so events raised while the dialog is open
         ' reach it; cookie identifies that sink for Unadvise.
-        frm.Advise(New IIFileDialogEvents(Me), cookie)
+        fileDialog.Advise(New IIFileDialogEvents(Me), cookie)
 
         ' Show blocks until the dialog closes; any result other than S_OK, including the user
         ' cancelling, falls through to the Cancel return.
-        If frm.Show(If(owner Is Nothing, IntPtr.Zero, owner.Handle)) = S_OK Then
+        If fileDialog.Show(If(owner Is Nothing, IntPtr.Zero, owner.Handle)) = S_OK Then
             Dim pItem As m_IFileDialog.IShellItem = Nothing
             Dim path As IntPtr = Nothing
 
 
             ' AndAlso runs these in order, so GetDisplayName is called only after GetResult
             ' succeeds, and a zero path pointer is never read or freed.
-            If frm.GetResult(pItem) = S_OK AndAlso pItem.GetDisplayName(&H80058000UI, path) = S_OK AndAlso path <> IntPtr.Zero Then
+            If fileDialog.GetResult(pItem) = S_OK AndAlso pItem.GetDisplayName(CUInt(m_IFileDialog.SIGDN.SIGDN_FILESYSPATH), path) = S_OK AndAlso path <> IntPtr.Zero Then
                 Try
                     File = Marshal.PtrToStringAuto(path)
 
                     ' Detaches the sink before returning OK, because this path returns before
                     ' the Unadvise below.
-                    frm.Unadvise(cookie)
+                    fileDialog.Unadvise(cookie)
 
                     Return System.Windows.Forms.DialogResult.OK
                 Finally
@@ -538,7 +538,7 @@ Public Class IISaveFileDialog
 
         ' Reached only when the dialog was cancelled or no path could be read, and it detaches
         ' the event sink there.
-        frm.Unadvise(cookie)
+        fileDialog.Unadvise(cookie)
 
         Return System.Windows.Forms.DialogResult.Cancel
     End Function
