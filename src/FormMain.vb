@@ -313,7 +313,7 @@ Partial Public Class FormMain
     ''' <summary>
     ''' Renderer size index for subpage thumbnails, used wherever a subpage bitmap is rebuilt.
     ''' </summary>
-    Public thumnnailFontSize As Integer
+    Public thumbnailFontSize As Integer
     ''' <summary>
     ''' Recomputed by each drawPage as cursorY &lt;&gt; 0 and passed with interpretDictionary to the
     ''' renderer, so the renderer receives False whenever the cursor is on the header row.
@@ -346,10 +346,10 @@ Partial Public Class FormMain
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         renderer = New TeletextRenderer
-        For thumnnailFontSize = 1 To UBound(renderer.fontSizes)
-            If renderer.fontSizes(thumnnailFontSize).Width * 40 > 200 Then Exit For
+        For thumbnailFontSize = 1 To UBound(renderer.fontSizes)
+            If renderer.fontSizes(thumbnailFontSize).Width * 40 > 200 Then Exit For
         Next
-        thumnnailFontSize = thumnnailFontSize - 1
+        thumbnailFontSize = thumbnailFontSize - 1
 
         blinkTimer = New System.Timers.Timer(333.25)
         AddHandler blinkTimer.Elapsed, AddressOf BlinkTimerElapsed
@@ -435,7 +435,7 @@ Partial Public Class FormMain
         showHeader = True
         ' Thumbnail arguments, by position as in drawPage: no box, blink phase off, hidden
         ' information shown, no control codes, no placeholder substitution.
-        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, False, -1)
+        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, False, -1)
 
     End Sub
 
@@ -494,7 +494,7 @@ Partial Public Class FormMain
 
             Dim tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
             tempPP.row = ArrayCopyRow()
-            subpageList.updatePage(renderer.generateBitmap(row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, CInt(subpageList.currentSelectedItems(0)))
+            subpageList.updatePage(renderer.generateBitmap(row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, CInt(subpageList.currentSelectedItems(0)))
 
         End If
 
@@ -1935,7 +1935,7 @@ Partial Public Class FormMain
                     If canvasIndex <> -1 Then
 
                         shiftDown(tempPP.row)
-                        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, False, -1)
+                        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, False, -1)
 
                         tempPP = New pageProperties
                         tempPP.row = New String(24) {}
@@ -1998,7 +1998,7 @@ Partial Public Class FormMain
         ' The last subpage is stored after the loop, also when reading stopped with an error or
         ' the file had no PN line.
         shiftDown(tempPP.row)
-        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, False, -1)
+        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, False, -1)
         subpageList.bringFocusTo(0)
 
         ' The cursor starts at the first row below the header.
@@ -2166,7 +2166,7 @@ Partial Public Class FormMain
         Dim tempPP As pageProperties
 
         tempPP.row = T42rows
-        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, True, -1)
+        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, True, -1)
 
     End Sub
 
@@ -2179,7 +2179,7 @@ Partial Public Class FormMain
         Dim tempPP = CType(subpageList.getCurrentPagePP(), pageProperties)
         tempPP.row = ArrayCopyRow()
 
-        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, True, CInt(subpageList.currentSelectedItems(0)))
+        subpageList.insertPage(renderer.generateBitmap(tempPP.row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, True, CInt(subpageList.currentSelectedItems(0)))
 
     End Sub
 
@@ -2630,7 +2630,7 @@ Partial Public Class FormMain
 
             bitmapToTeletext(bmp, tempPP.row)
 
-            subpageList.updatePage(renderer.generateBitmap(tempPP.row, thumnnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, i)
+            subpageList.updatePage(renderer.generateBitmap(tempPP.row, thumbnailFontSize, charSet, False, False, True, False, allowBlack, False, Nothing), tempPP, i)
 
             g.Dispose()
 

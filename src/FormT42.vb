@@ -52,7 +52,7 @@ Public Class FormT42
     ''' This is an index into teletextRenderer.fontSizes, chosen in FormT42_Load so that 40 columns
     ''' fit in about 200 pixels.
     ''' </summary>
-    Dim thumnnailFontSize As Integer
+    Dim thumbnailFontSize As Integer
 
     ''' <summary>
     ''' One stored copy of a page. SubPages_indexChanged looks copies up by _id using the id value
@@ -258,13 +258,13 @@ Public Class FormT42
         ' The loop stops at the first size wider than 200 pixels for 40 columns, and the decrement
         ' steps back one. If no size is too wide, the loop ends at UBound + 1 and the result is
         ' UBound.
-        For thumnnailFontSize = 1 To UBound(teletextRenderer.fontSizes, 1)
-            If teletextRenderer.fontSizes(thumnnailFontSize).Width * 40 > 200 Then
+        For thumbnailFontSize = 1 To UBound(teletextRenderer.fontSizes, 1)
+            If teletextRenderer.fontSizes(thumbnailFontSize).Width * 40 > 200 Then
                 Exit For
             End If
         Next
 
-        thumnnailFontSize = thumnnailFontSize - 1
+        thumbnailFontSize = thumbnailFontSize - 1
 
         SplitContainer1.Panel1MinSize = 320
 
@@ -491,7 +491,7 @@ Public Class FormT42
 
                 ' page.id travels with the thumbnail. SubPages_indexChanged later queries _id with
                 ' the value getPagePP returns.
-                SubPages.insertPage(teletextRenderer.generateBitmap(rows, thumnnailFontSize, 0, False, False, True, False, True, False, Nothing), page.id, False, -1)
+                SubPages.insertPage(teletextRenderer.generateBitmap(rows, thumbnailFontSize, 0, False, False, True, False, True, False, Nothing), page.id, False, -1)
             Next
         Next
 

@@ -48,7 +48,7 @@ Public Class FormNew
             importEditTF(hashstring(i))
             ' Renders the buffer exactly as just decoded, so this call must stay after
             ' importEditTF in the same iteration.
-            subpages.insertPage(teletextRenderer.generateBitmap(row, FormMain.thumnnailFontSize, 0, False, False, True, False, False, False, Nothing), Nothing, False, -1)
+            subpages.insertPage(teletextRenderer.generateBitmap(row, FormMain.thumbnailFontSize, 0, False, False, True, False, False, False, Nothing), Nothing, False, -1)
         Next
         subpages.setTitle("")
         Me.Controls.Add(subpages)
