@@ -1823,20 +1823,20 @@ Partial Public Class FormMain
 
         Dim outstr As String = ""
         Dim i As Integer
-        Dim canvasIndex As Integer = 0
+        Dim subpageNumber As Integer = 0
 
         For lCount As Integer = 0 To subpageList.count() - 1
 
             Dim tempPP = CType(subpageList.getPagePP(lCount), pageProperties)
-            canvasIndex = canvasIndex + 1
+            subpageNumber = subpageNumber + 1
 
-            outstr = outstr & "PN," & tempPP.PN & canvasIndex.ToString().PadLeft(2, "0"c) & vbNewLine
+            outstr = outstr & "PN," & tempPP.PN & subpageNumber.ToString().PadLeft(2, "0"c) & vbNewLine
             outstr = outstr & "FL," & tempPP.FL & vbNewLine
             outstr = outstr & "CT," & tempPP.CT & vbNewLine
             outstr = outstr & "DE," & tempPP.DE & vbNewLine
             outstr += "DS,inserter" & vbNewLine
             outstr = outstr & "PS," & tempPP.PS & vbNewLine
-            outstr = outstr & "SC," & canvasIndex.ToString().PadLeft(4, "0"c) & vbNewLine
+            outstr = outstr & "SC," & subpageNumber.ToString().PadLeft(4, "0"c) & vbNewLine
 
             ' Rows that are all spaces are not written; loadData fills missing rows with spaces.
             For i = 0 To 24
