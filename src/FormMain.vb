@@ -1413,7 +1413,7 @@ Partial Public Class FormMain
             Exit Sub
         End If
 
-        If (e.Button) = MouseButtons.Left Then
+        If e.Button = MouseButtons.Left Then
 
             'Mode not selected
             If drawType = "" Then 'What are we trying to do?
@@ -1524,7 +1524,7 @@ Partial Public Class FormMain
         ' Skips moves that report the mouse-down position itself.
         If (Not (e.Location = currentDrag.mouseDownLocation)) Then
 
-            If (((e.Button) = MouseButtons.Left)) Then
+            If e.Button = MouseButtons.Left Then
 
                 Dim canvasPoint As Point
                 Dim snapX As Integer
@@ -1663,7 +1663,7 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub Picturebox1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseUp
 
-        If ((e.Button = MouseButtons.Left And ((Control.ModifierKeys = Keys.Control) Or (Control.ModifierKeys = Keys.Alt)))) Then
+        If e.Button = MouseButtons.Left And ((Control.ModifierKeys = Keys.Control) Or (Control.ModifierKeys = Keys.Alt)) Then
             Exit Sub
         End If
 
